@@ -490,10 +490,10 @@ Public Class CommonDataAccess
             lstParameters.Add(New Item("LogHeaderTypeSys", CInt(headerType)))
             lstParameters.Add(New Item("LogHeaderStatusTypeSys", CInt(headerStatusType)))
             lstParameters.Add(New Item("LogHeaderName", headerName))
-            If message IsNot Nothing Then
+            If headerMessage IsNot Nothing Then
                 lstParameters.Add(New Item("HeaderMessage", headerMessage))
             End If
-            If details IsNot Nothing Then
+            If headerDetails IsNot Nothing Then
                 lstParameters.Add(New Item("HeaderDetails", headerDetails))
             End If
 

@@ -1,0 +1,23 @@
+Imports System.Text
+
+''' <summary>
+''' Message boxes for errors, and the text they show for an exception.
+''' </summary>
+Public Class AdvMessageBox
+
+    ''' <summary>Message, type, source and stack of the exception, then of each inner exception.</summary>
+    Public Shared Function PrintExceptionRec(ByVal ex As Exception) As String
+        Dim text As New StringBuilder
+        Dim level As Integer = 0
+        While ex IsNot Nothing
+            If level > 0 Then text.AppendLine("InnerException>>")
+            text.AppendLine("Message: " & ex.Message)
+            text.AppendLine("ExceptionType: " & ex.GetType().FullName)
+            If ex.Source IsNot Nothing Then text.AppendLine("Source: " & ex.Source)
+            If ex.StackTrace IsNot Nothing Then text.AppendLine("StackTrace: " & ex.StackTrace)
+            ex = ex.InnerException
+            level += 1
+        End While
+        Return text.ToString()
+    End Function
+End Class

@@ -1,0 +1,12 @@
+Imports System.Reflection
+
+''' <summary>Texts from an assembly's attributes.</summary>
+Public Class AssemblyDetails
+
+    ''' <summary>The AssemblyProduct text, or the assembly's name when it has none.</summary>
+    Public Shared Function GetProductName(ByVal asm As Assembly) As String
+        Dim product As AssemblyProductAttribute = asm.GetCustomAttribute(Of AssemblyProductAttribute)()
+        If product Is Nothing OrElse String.IsNullOrEmpty(product.Product) Then Return asm.GetName().Name
+        Return product.Product
+    End Function
+End Class

@@ -1,0 +1,246 @@
+Imports System.Threading
+
+''' <summary>
+''' A name/value pair: Value is the name or display part, Tag the payload.
+''' </summary>
+Public Class Item
+    Public Property Value As Object
+    Public Property Tag As Object
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal value As Object, ByVal tag As Object)
+        Me.Value = value
+        Me.Tag = tag
+    End Sub
+
+    Public Overrides Function ToString() As String
+        Return Convert.ToString(Value)
+    End Function
+End Class
+
+''' <summary>
+''' A generic list that XmlSerializer can write and read.
+''' </summary>
+<Serializable()>
+Public Class ArrayList(Of T)
+    Inherits List(Of T)
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal items As IEnumerable(Of T))
+        MyBase.New(items)
+    End Sub
+
+    ''' <summary>
+    ''' Removes neighbouring equal items; on a sorted list that leaves each item once.
+    ''' </summary>
+    Public Sub RemoveDuplicate()
+        For i As Integer = Count - 1 To 1 Step -1
+            If EqualityComparer(Of T).Default.Equals(Me(i), Me(i - 1)) Then RemoveAt(i)
+        Next
+    End Sub
+End Class
+
+''' <summary>
+''' Key/value pair ordered by its key.
+''' </summary>
+Public Class MapItem(Of TKey, TValue)
+    Implements IComparable(Of MapItem(Of TKey, TValue)), IComparable
+
+    Public Property Key As TKey
+    Public Property Value As TValue
+
+    Public Sub New(ByVal key As TKey, ByVal value As TValue)
+        Me.Key = key
+        Me.Value = value
+    End Sub
+
+    Public Function CompareTo(ByVal other As MapItem(Of TKey, TValue)) As Integer Implements IComparable(Of MapItem(Of TKey, TValue)).CompareTo
+        Return Comparer(Of TKey).Default.Compare(Key, other.Key)
+    End Function
+
+    Private Function CompareTo1(ByVal obj As Object) As Integer Implements IComparable.CompareTo
+        Return CompareTo(DirectCast(obj, MapItem(Of TKey, TValue)))
+    End Function
+End Class
+
+''' <summary>
+''' A list with an optional lock. With LockEnabled each call waits up to MillisecondsTimeout for
+''' the lock and throws TimeoutException past it. It serves as a queue (Enqueue/Dequeue) and as a
+''' sorted list (BinaryAdd/BinarySearch with the items' own ordering).
+''' </summary>
+Public Class ArrayListSlim(Of T)
+    Implements IEnumerable(Of T)
+
+    Protected ReadOnly items As New List(Of T)
+    Public ReadOnly Property ArrayLock As New ReaderWriterLockSlim(LockRecursionPolicy.SupportsRecursion)
+    Public Property LockEnabled As Boolean
+    Public Property MillisecondsTimeout As Integer = Timeout.Infinite
+
+    Public Event Inserting(ByVal sender As Object, ByVal e As CancelEventArgs(Of T))
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal lockEnabled As Boolean, ByVal millisecondsTimeout As Integer)
+        Me.LockEnabled = lockEnabled
+        Me.MillisecondsTimeout = millisecondsTimeout
+    End Sub
+
+    Protected Function Locked(Of TResult)(ByVal work As Func(Of TResult)) As TResult
+        If Not LockEnabled Then Return work()
+        If Not ArrayLock.TryEnterWriteLock(MillisecondsTimeout) Then Throw New TimeoutException("The list lock was not free in time.")
+        Try
+            Return work()
+        Finally
+            ArrayLock.ExitWriteLock()
+        End Try
+    End Function
+
+    Private Function CanInsert(ByVal item As T) As Boolean
+        Dim e As New CancelEventArgs(Of T)(item)
+        RaiseEvent Inserting(Me, e)
+        Return Not e.Cancel
+    End Function
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return Locked(Function() items.Count)
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal index As Integer) As T
+        Get
+            Return Locked(Function() items(index))
+        End Get
+    End Property
+
+    Public Sub Add(ByVal item As T)
+        If CanInsert(item) Then Locked(Function() As Boolean
+                                           items.Add(item)
+                                           Return True
+                                       End Function)
+    End Sub
+
+    Public Sub Enqueue(ByVal item As T)
+        Add(item)
+    End Sub
+
+    ''' <summary>Takes the oldest item; Nothing when empty.</summary>
+    Public Function Dequeue() As T
+        Return Locked(Function() As T
+                          If items.Count = 0 Then Return Nothing
+                          Dim first As T = items(0)
+                          items.RemoveAt(0)
+                          Return first
+                      End Function)
+    End Function
+
+    Public Function BinarySearch(ByVal item As T) As Integer
+        Return Locked(Function() items.BinarySearch(item))
+    End Function
+
+    ''' <summary>Inserts in sort order.</summary>
+    Public Sub BinaryAdd(ByVal item As T)
+        If CanInsert(item) Then Locked(Function() As Boolean
+                                           Dim index As Integer = items.BinarySearch(item)
+                                           items.Insert(If(index < 0, Not index, index), item)
+                                           Return True
+                                       End Function)
+    End Sub
+
+    Public Sub Remove(ByVal item As T)
+        Locked(Function() items.Remove(item))
+    End Sub
+
+    Public Sub Clear()
+        Locked(Function() As Boolean
+                   items.Clear()
+                   Return True
+               End Function)
+    End Sub
+
+    Public Function ToArray() As T()
+        Return Locked(Function() items.ToArray())
+    End Function
+
+    Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+        Return DirectCast(ToArray(), IEnumerable(Of T)).GetEnumerator()
+    End Function
+
+    Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return GetEnumerator()
+    End Function
+End Class
+
+''' <summary>
+''' MapItems kept in ascending key order, with an optional lock (see ArrayListSlim).
+''' </summary>
+Public Class MapArrayListSlim(Of TKey, TValue)
+    Inherits ArrayListSlim(Of MapItem(Of TKey, TValue))
+
+    Public Event Inserted(ByVal sender As Object, ByVal e As EventArgs(Of MapItem(Of TKey, TValue)))
+    Public Event Removed(ByVal sender As Object, ByVal e As EventArgs(Of MapItem(Of TKey, TValue)))
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal lockEnabled As Boolean, ByVal millisecondsTimeout As Integer)
+        MyBase.New(lockEnabled, millisecondsTimeout)
+    End Sub
+
+    ''' <summary>Index of the key, or a negative number when it is absent.</summary>
+    Public Overloads Function BinarySearch(ByVal key As TKey) As Integer
+        Return MyBase.BinarySearch(New MapItem(Of TKey, TValue)(key, Nothing))
+    End Function
+
+    ''' <summary>The item with this key, or Nothing.</summary>
+    Public Overloads ReadOnly Property Item(ByVal key As TKey, ByVal byKey As Boolean) As MapItem(Of TKey, TValue)
+        Get
+            Return Locked(Function() As MapItem(Of TKey, TValue)
+                              Dim index As Integer = BinarySearch(key)
+                              Return If(index < 0, Nothing, items(index))
+                          End Function)
+        End Get
+    End Property
+
+    Public Overloads Sub BinaryAdd(ByVal item As MapItem(Of TKey, TValue))
+        MyBase.BinaryAdd(item)
+        RaiseEvent Inserted(Me, New EventArgs(Of MapItem(Of TKey, TValue))(item))
+    End Sub
+
+    Public Overloads Sub BinaryAdd(ByVal key As TKey, ByVal value As TValue)
+        BinaryAdd(New MapItem(Of TKey, TValue)(key, value))
+    End Sub
+
+    Public Overloads Sub Remove(ByVal key As TKey)
+        Dim found As MapItem(Of TKey, TValue) = Item(key, True)
+        If found Is Nothing Then Exit Sub
+        MyBase.Remove(found)
+        RaiseEvent Removed(Me, New EventArgs(Of MapItem(Of TKey, TValue))(found))
+    End Sub
+
+    Public Sub RemoveAt(ByVal index As Integer)
+        Dim found As MapItem(Of TKey, TValue) = Item(index)
+        MyBase.Remove(found)
+        RaiseEvent Removed(Me, New EventArgs(Of MapItem(Of TKey, TValue))(found))
+    End Sub
+
+    ''' <summary>Sorts by key, for items appended with Add.</summary>
+    Public Sub Sort()
+        Locked(Function() As Boolean
+                   items.Sort()
+                   Return True
+               End Function)
+    End Sub
+End Class
+
+''' <summary>
+''' MapItems sorted by key, without a lock.
+''' </summary>
+Public Class MapArrayList(Of TKey, TValue)
+    Inherits MapArrayListSlim(Of TKey, TValue)
+End Class

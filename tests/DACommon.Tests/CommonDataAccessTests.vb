@@ -1,0 +1,27 @@
+Public Class CommonDataAccessTests
+
+    <Fact>
+    Public Sub PrepareParametersWritesEachKindOfValueAsExecArguments()
+        Dim parameters As New ArrayList(Of Item)
+        parameters.Add(New Item("Name", "O'Brien"))
+        parameters.Add(New Item("Runtime", New Date(2026, 3, 4, 5, 6, 7)))
+        parameters.Add(New Item("Enabled", True))
+        parameters.Add(New Item("Message", Nothing))
+        parameters.Add(New Item("Count", 42))
+        parameters.Add(New Item("", 7))
+
+        Assert.Equal("@Name= 'O''Brien', @Runtime= '2026-03-04 05:06:07', @Enabled= 1, @Message= NULL, @Count= 42, 7",
+                     CommonDataAccess.PrepareParameters(parameters))
+    End Sub
+
+    <Fact>
+    Public Sub PrepareParametersRefusesAnUnsafeNameOrAMissingItem()
+        Dim unsafeName As New ArrayList(Of Item)
+        unsafeName.Add(New Item("x; DROP TABLE Users", 1))
+        Assert.Equal("Invalid database parameters.", Assert.Throws(Of Exception)(Function() CommonDataAccess.PrepareParameters(unsafeName)).Message)
+
+        Dim missing As New ArrayList(Of Item)
+        missing.Add(Nothing)
+        Assert.Throws(Of ProgramException)(Function() CommonDataAccess.PrepareParameters(missing))
+    End Sub
+End Class
