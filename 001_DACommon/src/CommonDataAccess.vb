@@ -807,7 +807,7 @@ Public Class CommonDataAccess
                         ' only when the stored date part carries no days.
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyOccursOnceTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             occursOnceTime = tmpts
                         Else
                             occursOnceTime = Nothing
@@ -817,7 +817,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyStartTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             startTime = tmpts
                         Else
                             startTime = Nothing
@@ -827,7 +827,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyEndTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             endTime = tmpts
                         Else
                             endTime = Nothing
@@ -863,7 +863,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyOccursOnceTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             occursOnceTime = tmpts
                         Else
                             occursOnceTime = Nothing
@@ -873,7 +873,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyStartTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             startTime = tmpts
                         Else
                             startTime = Nothing
@@ -883,7 +883,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyEndTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             endTime = tmpts
                         Else
                             endTime = Nothing
@@ -930,7 +930,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyOccursOnceTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             occursOnceTime = tmpts
                         Else
                             occursOnceTime = Nothing
@@ -940,7 +940,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyStartTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             startTime = tmpts
                         Else
                             startTime = Nothing
@@ -950,7 +950,7 @@ Public Class CommonDataAccess
 
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyEndTime").Value
-                            Dim tmpts As TimeSpan = New TimeSpan(nt.Ticks)
+                            Dim tmpts As TimeSpan = nt.TimeOfDay
                             endTime = tmpts
                         Else
                             endTime = Nothing
