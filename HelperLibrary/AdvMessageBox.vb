@@ -1,9 +1,19 @@
 Imports System.Text
+Imports System.Windows.Forms
 
 ''' <summary>
 ''' Message boxes for errors, and the text they show for an exception.
 ''' </summary>
 Public Class AdvMessageBox
+
+    ''' <summary>Shows the exception's message, with its full text under it.</summary>
+    Public Shared Function Show(ByVal ex As Exception) As DialogResult
+        Return Show(ex, Application.ProductName)
+    End Function
+
+    Public Shared Function Show(ByVal ex As Exception, ByVal caption As String) As DialogResult
+        Return MessageBox.Show(ex.Message & Environment.NewLine & Environment.NewLine & PrintExceptionRec(ex), caption, MessageBoxButtons.OK, MessageBoxIcon.Error)
+    End Function
 
     ''' <summary>Message, type, source and stack of the exception, then of each inner exception.</summary>
     Public Shared Function PrintExceptionRec(ByVal ex As Exception) As String

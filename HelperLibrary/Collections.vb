@@ -20,18 +20,106 @@ Public Class Item
     End Function
 End Class
 
+Public Delegate Sub ArrayListEventHandler(Of T)(ByVal e As ArrayListEventArgs(Of T))
+
+''' <summary>The item an ArrayList(Of T) took in or let go.</summary>
+Public Class ArrayListEventArgs(Of T)
+    Inherits System.EventArgs
+
+    Public ReadOnly Property Item As T
+
+    Public Sub New(ByVal item As T)
+        Me.Item = item
+    End Sub
+End Class
+
 ''' <summary>
-''' A generic list that XmlSerializer can write and read.
+''' A typed System.Collections.ArrayList that XmlSerializer can write and read. ItemInserted and
+''' ItemRemoved follow every item that enters or leaves it (Sort moves items without either).
 ''' </summary>
 <Serializable()>
 Public Class ArrayList(Of T)
-    Inherits List(Of T)
+    Inherits System.Collections.ArrayList
+    Implements IEnumerable(Of T)
+
+    Public Event ItemInserted As ArrayListEventHandler(Of T)
+    Public Event ItemRemoved As ArrayListEventHandler(Of T)
 
     Public Sub New()
     End Sub
 
+    Public Sub New(ByVal capacity As Integer)
+        MyBase.New(capacity)
+    End Sub
+
     Public Sub New(ByVal items As IEnumerable(Of T))
-        MyBase.New(items)
+        For Each element As T In items
+            Add(element)
+        Next
+    End Sub
+
+    Default Public Shadows Property Item(ByVal index As Integer) As T
+        Get
+            Return DirectCast(MyBase.Item(index), T)
+        End Get
+        Set(ByVal value As T)
+            MyBase.Item(index) = value
+        End Set
+    End Property
+
+    Public Overloads Function Add(ByVal item As T) As Integer
+        Return Add(CObj(item))
+    End Function
+
+    Public Overrides Function Add(ByVal value As Object) As Integer
+        Dim index As Integer = MyBase.Add(value)
+        RaiseEvent ItemInserted(New ArrayListEventArgs(Of T)(DirectCast(value, T)))
+        Return index
+    End Function
+
+    Public Overrides Sub Insert(ByVal index As Integer, ByVal value As Object)
+        MyBase.Insert(index, value)
+        RaiseEvent ItemInserted(New ArrayListEventArgs(Of T)(DirectCast(value, T)))
+    End Sub
+
+    Public Overrides Sub AddRange(ByVal c As ICollection)
+        For Each element As Object In c.Cast(Of Object)().ToArray()
+            Add(element)
+        Next
+    End Sub
+
+    Public Overrides Sub RemoveAt(ByVal index As Integer)
+        Dim removed As T = Me(index)
+        MyBase.RemoveAt(index)
+        RaiseEvent ItemRemoved(New ArrayListEventArgs(Of T)(removed))
+    End Sub
+
+    Public Overrides Sub Remove(ByVal obj As Object)
+        Dim index As Integer = IndexOf(obj)
+        If index >= 0 Then RemoveAt(index)
+    End Sub
+
+    Public Overrides Sub Clear()
+        Dim removed As Object() = ToArray()
+        MyBase.Clear()
+        For Each element As T In removed
+            RaiseEvent ItemRemoved(New ArrayListEventArgs(Of T)(element))
+        Next
+    End Sub
+
+    Public Overloads Function Contains(ByVal item As T) As Boolean
+        Return MyBase.Contains(item)
+    End Function
+
+    ''' <summary>Index of the item in the sorted list, or a negative number when it is absent.</summary>
+    Public Overloads Function BinarySearch(ByVal item As T) As Integer
+        Return MyBase.BinarySearch(item)
+    End Function
+
+    ''' <summary>Inserts in ascending order.</summary>
+    Public Sub BinaryAdd(ByVal item As T)
+        Dim index As Integer = BinarySearch(item)
+        Insert(If(index < 0, Not index, index), item)
     End Sub
 
     ''' <summary>
@@ -39,8 +127,47 @@ Public Class ArrayList(Of T)
     ''' </summary>
     Public Sub RemoveDuplicate()
         For i As Integer = Count - 1 To 1 Step -1
-            If EqualityComparer(Of T).Default.Equals(Me(i), Me(i - 1)) Then RemoveAt(i)
+            If Equals(MyBase.Item(i), MyBase.Item(i - 1)) Then RemoveAt(i)
         Next
+    End Sub
+
+    Public Shadows Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+        Return Enumerable.Cast(Of T)(DirectCast(ToArray(), IEnumerable)).GetEnumerator()
+    End Function
+End Class
+
+''' <summary>
+''' Compares two lists item by item in their sort order. Items found in both lists go to
+''' MatchedListA/B when they are equal (IEquatable) and to UnmatchedListA/B when they differ; items
+''' found in one list only go to NewListA or NewListB. The A and B lists pair up by index.
+''' </summary>
+Public Class Compare2Lists(Of T)
+    Public ReadOnly Property NewListA As New ArrayList(Of T)
+    Public ReadOnly Property NewListB As New ArrayList(Of T)
+    Public ReadOnly Property MatchedListA As New ArrayList(Of T)
+    Public ReadOnly Property MatchedListB As New ArrayList(Of T)
+    Public ReadOnly Property UnmatchedListA As New ArrayList(Of T)
+    Public ReadOnly Property UnmatchedListB As New ArrayList(Of T)
+
+    Public Sub Analyze(ByVal listA As ArrayList(Of T), ByVal listB As ArrayList(Of T))
+        Dim a As T() = listA.OrderBy(Function(x) x, Comparer(Of T).Default).ToArray()
+        Dim b As T() = listB.OrderBy(Function(x) x, Comparer(Of T).Default).ToArray()
+        Dim i As Integer = 0, j As Integer = 0
+        While i < a.Length OrElse j < b.Length
+            Dim order As Integer = If(i >= a.Length, 1, If(j >= b.Length, -1, Comparer(Of T).Default.Compare(a(i), b(j))))
+            If order < 0 Then
+                NewListA.Add(a(i)) : i += 1
+            ElseIf order > 0 Then
+                NewListB.Add(b(j)) : j += 1
+            Else
+                If EqualityComparer(Of T).Default.Equals(a(i), b(j)) Then
+                    MatchedListA.Add(a(i)) : MatchedListB.Add(b(j))
+                Else
+                    UnmatchedListA.Add(a(i)) : UnmatchedListB.Add(b(j))
+                End If
+                i += 1 : j += 1
+            End If
+        End While
     End Sub
 End Class
 
@@ -214,6 +341,16 @@ Public Class MapArrayListSlim(Of TKey, TValue)
 
     Public Overloads Sub BinaryAdd(ByVal key As TKey, ByVal value As TValue)
         BinaryAdd(New MapItem(Of TKey, TValue)(key, value))
+    End Sub
+
+    Public Overloads Sub Add(ByVal key As TKey, ByVal value As TValue)
+        Add(New MapItem(Of TKey, TValue)(key, value))
+    End Sub
+
+    Public Sub AddRange(ByVal other As IEnumerable(Of MapItem(Of TKey, TValue)))
+        For Each entry As MapItem(Of TKey, TValue) In other.ToArray()
+            Add(entry)
+        Next
     End Sub
 
     Public Overloads Sub Remove(ByVal key As TKey)

@@ -49,11 +49,11 @@ namespace FenteNia
             if (item != null)
             {
                 EntryID = item.Id.ToString();
-                Sensitivity = item.Sensitivity;
+                Sensitivity = (EBSensitivity)item.Sensitivity;
                 Subject = item.Subject;
                 Location = item.Location;
                 occurenceDate = item.Start;
-                BusyStatus = item.LegacyFreeBusyStatus;
+                BusyStatus = (EBBusyStatus)item.LegacyFreeBusyStatus;
                 Duration = item.Duration;
                 End = item.End;
                 DateCreated = item.DateTimeCreated;

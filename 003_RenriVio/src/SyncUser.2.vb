@@ -541,7 +541,7 @@ Public Class SyncUserCollection
                 If TemplateHeader.Lines(I).ItemType = GlobalLibrary.Global.ADItemType.User Then
                     newUser.SetValues(UserAC)
                     adItems_Renamed.Add(newUser)
-                ElseIf TemplateHeader.Lines(I).ItemType = GlobalLibrary.Global.ADItemType.Container OrElse TemplateHeader.Lines(I).ItemType = GlobalLibrary.Global.ADItemType.Group Then
+                ElseIf TemplateHeader.Lines(I).ItemType = GlobalLibrary.Global.ADItemType.OU OrElse TemplateHeader.Lines(I).ItemType = GlobalLibrary.Global.ADItemType.Group Then
                     retADUserColl = ADirectory.Search(TemplateHeader.Filter, Nothing, Nothing, UserAC)
                     adItems_Renamed.AddRange(retADUserColl)
                 Else
