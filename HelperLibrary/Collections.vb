@@ -20,6 +20,20 @@ Public Class Item
     End Function
 End Class
 
+''' <summary>A pair of typed values: Value and Tag.</summary>
+Public Class Item(Of T1, T2)
+    Public Property Value As T1
+    Public Property Tag As T2
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal value As T1, ByVal tag As T2)
+        Me.Value = value
+        Me.Tag = tag
+    End Sub
+End Class
+
 Public Delegate Sub ArrayListEventHandler(Of T)(ByVal e As ArrayListEventArgs(Of T))
 
 ''' <summary>The item an ArrayList(Of T) took in or let go.</summary>
@@ -279,7 +293,7 @@ Public Class ArrayListSlim(Of T)
                                        End Function)
     End Sub
 
-    Public Sub Remove(ByVal item As T)
+    Public Overridable Sub Remove(ByVal item As T)
         Locked(Function() items.Remove(item))
     End Sub
 
@@ -353,17 +367,39 @@ Public Class MapArrayListSlim(Of TKey, TValue)
         Next
     End Sub
 
+    ''' <summary>The item with this key, or Nothing.</summary>
+    Public Overloads ReadOnly Property Item(ByVal key As TKey) As MapItem(Of TKey, TValue)
+        Get
+            Return Item(key, True)
+        End Get
+    End Property
+
+    ''' <summary>The first item holding this value, or Nothing.</summary>
+    Public Overloads ReadOnly Property Item(ByVal held As TValue) As MapItem(Of TKey, TValue)
+        Get
+            Return ToArray().FirstOrDefault(Function(entry) Equals(entry.Value, held))
+        End Get
+    End Property
+
+    ''' <summary>Takes the last item off the list; Nothing when it is empty.</summary>
+    Public Function Pop() As MapItem(Of TKey, TValue)
+        Dim last As MapItem(Of TKey, TValue) = Locked(Function() If(items.Count = 0, Nothing, items(items.Count - 1)))
+        If last IsNot Nothing Then Remove(last)
+        Return last
+    End Function
+
+    Public Overrides Sub Remove(ByVal item As MapItem(Of TKey, TValue))
+        If Not Locked(Function() items.Remove(item)) Then Exit Sub
+        RaiseEvent Removed(Me, New EventArgs(Of MapItem(Of TKey, TValue))(item))
+    End Sub
+
     Public Overloads Sub Remove(ByVal key As TKey)
         Dim found As MapItem(Of TKey, TValue) = Item(key, True)
-        If found Is Nothing Then Exit Sub
-        MyBase.Remove(found)
-        RaiseEvent Removed(Me, New EventArgs(Of MapItem(Of TKey, TValue))(found))
+        If found IsNot Nothing Then Remove(found)
     End Sub
 
     Public Sub RemoveAt(ByVal index As Integer)
-        Dim found As MapItem(Of TKey, TValue) = Item(index)
-        MyBase.Remove(found)
-        RaiseEvent Removed(Me, New EventArgs(Of MapItem(Of TKey, TValue))(found))
+        Remove(Item(index))
     End Sub
 
     ''' <summary>Sorts by key, for items appended with Add.</summary>

@@ -33,7 +33,7 @@ UPDATE Schedules SET DailyOccursOnceTime = '2000-01-01 00:00:00' WHERE ScheduleS
 SELECT setval(pg_get_serial_sequence('schedules', 'schedulesys'), 100);
 
 INSERT INTO ScheduleActions (ScheduleActionSys, ScheduleActionName, ScheduleActionTypeSys, Command, Enabled, IsBuiltIn, ScheduleSys) VALUES
-    (1, 'Check Queue', 2, NULL, true, true, 1),
-    (2, 'Exchange Synchronization', 5, NULL, true, true, 1),
+    (1, 'Exchange Synchronization', 5, NULL, true, true, 1),
+    (2, 'Check Queue', 2, NULL, true, true, 1),
     (3, 'Backup Database', 3, E'DECLARE @BackupLocation nvarchar(255)\nSET @BackupLocation = ''''\nExec BackupDatabase @BackupLocation', false, true, 2);
 SELECT setval(pg_get_serial_sequence('scheduleactions', 'scheduleactionsys'), 100);

@@ -108,7 +108,7 @@ Partial Public Class ActiveDirectorySync
             ' stops before UpdateActions. None of the rows then reach the engine.
             For Each r As DataRow In Result.Tables(0).Rows
                 Dim syncUsers As New SyncUserCollection
-                syncUsers.Type = SyncType.Automatic
+                syncUsers.Type = SyncType.Auto
                 syncUsers.DataAcess = ServiceData.DataAccess
                 syncUsers.Settings = ServiceData.EBDataAccess.Settings
 

@@ -675,7 +675,7 @@ Public Class ChatService
     Private Sub CopyInfo(ByVal src As UserChatSession, ByVal dst As ChatMessage)
         dst.FromContactSys = src.ContactSys
         dst.FromFullName = src.FullName
-        dst.SetFromUserName(src.UserName)
+        dst.SetFromUserName(src.UserName, Nothing)
         dst.OrganizationSys = src.OrganizationSys
         dst.OrganizationName = src.OrganizationName
     End Sub
@@ -691,7 +691,7 @@ Public Class ChatService
     Private Sub tapiObject_AddressStatusChanged(ByVal sender As Object, ByVal e As GlobalTAPI.AddressStatusChangedEventArgs)
         Try
             DALogReport.WriteLine(String.Format("[TAPI Event]: CallID: {0}, Extension: {1}, ChangeType: {2}, IsActive: {3}, IsCaller: {4}, RemotePartyName: {5}", e.CallId, e.Extension, e.ChangeType.ToString, e.IsActive.ToString, e.IsCaller.ToString, e.RemotePartyName), False)
-            ServiceData.EBDataAccess.InsertLogLine(TAPIheaderSys, "TAPI Event", LogLineType.Report, LogStatusType.Successfull, "TAPI Event", String.Format("[TAPI Event]: CallID: {0}, Extension: {1}, ChangeType: {2}, IsActive: {3}, IsCaller: {4}, RemotePartyName: {5}", e.CallId, e.Extension, e.ChangeType.ToString, e.IsActive.ToString, e.IsCaller.ToString, e.RemotePartyName), 0, "TAPI Service", LogHeaderType.TAPIEventLog)
+            ServiceData.EBDataAccess.InsertLogLine(TAPIheaderSys, "TAPI Event", LogLineType.Report, LogStatusType.Successfull, "TAPI Event", String.Format("[TAPI Event]: CallID: {0}, Extension: {1}, ChangeType: {2}, IsActive: {3}, IsCaller: {4}, RemotePartyName: {5}", e.CallId, e.Extension, e.ChangeType.ToString, e.IsActive.ToString, e.IsCaller.ToString, e.RemotePartyName), 0, "TAPI Service", LogHeaderType.TAPIEventLog, LogStatusType.Successfull, CStr("TAPI"))
             If ServiceData.EBDataAccess.EvtaRioSettings.TAPIEnabled Then
                 Dim value As MapArrayListSlim(Of UserChatSession, Winsock) = Nothing
                 Dim contactSyslist As New ArrayList(Of Integer)

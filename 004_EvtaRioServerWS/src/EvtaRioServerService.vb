@@ -13,7 +13,7 @@ Public Class EvtaRioServerService
     Private chatHost As ServiceHost
     Private activeDirectorySyncHost As ServiceHost
     Private activeSync As ActiveDirectorySync
-    Private exSync As Global.ExchangeSync
+    Private exSync As ExchangeSync
     Private chat As ChatService
 
     Public ReadOnly Property EBDataAccess() As EvtaRioServerDataAccess
@@ -67,7 +67,7 @@ Public Class EvtaRioServerService
             activeDirectorySyncHost.Open()
 
             ' Must exist before the next line, which calls into both activeSync and exSync.
-            exSync = New Global.ExchangeSync(Me)
+            exSync = New ExchangeSync(Me)
 
             ' Loads the schedules once at startup. Later loads happen on each schedule refresh.
             ScheduledTasks_Refreshed(Me, EventArgs.Empty)

@@ -23,11 +23,18 @@ Namespace ScheduleEngine
         Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
             Return ScheduleID.CompareTo(DirectCast(obj, ScheduleBase).ScheduleID)
         End Function
+
+        ''' <summary>The first run time later than after, or Nothing when the schedule runs no more.</summary>
+        Public MustOverride Function GetNextRuntime(ByVal after As DateTime) As DateTime?
     End Class
 
-    ''' <summary>Runs when the engine starts.</summary>
+    ''' <summary>Runs when the engine starts, and at no set time.</summary>
     Public Class ScheduleOnStartup
         Inherits ScheduleBase
+
+        Public Overrides Function GetNextRuntime(ByVal after As DateTime) As DateTime?
+            Return Nothing
+        End Function
     End Class
 
     ''' <summary>Runs once, at LaunchDate.</summary>
@@ -42,6 +49,11 @@ Namespace ScheduleEngine
         Public Sub New(ByVal launch As Date)
             LaunchDate = launch
         End Sub
+
+        Public Overrides Function GetNextRuntime(ByVal after As DateTime) As DateTime?
+            If LaunchDate > after Then Return LaunchDate
+            Return Nothing
+        End Function
     End Class
 
     ''' <summary>
@@ -76,6 +88,38 @@ Namespace ScheduleEngine
             Me.RecursEveryPeriod = recursEveryPeriod
             Me.DailyFrequencyType = dailyFrequencyType
         End Sub
+
+        ''' <summary>Whether the schedule runs on this day at all.</summary>
+        Protected MustOverride Function IsRunDay(ByVal day As Date) As Boolean
+
+        ''' <summary>The run times of one run day, in order.</summary>
+        Private Iterator Function TimesOfDay(ByVal day As Date) As IEnumerable(Of DateTime)
+            If DailyFrequencyType = ScheduleDailyFrequencyType.Once Then
+                Yield day + DailyOccursOnceTime.GetValueOrDefault()
+            ElseIf DailyOccursEvery.GetValueOrDefault() > 0 Then
+                Dim last As TimeSpan = If(DailyEndTime, New TimeSpan(23, 59, 59))
+                Dim time As TimeSpan = DailyStartTime.GetValueOrDefault()
+                While time <= last
+                    Yield day + time
+                    time = time.Add(TimeSpan.FromMinutes(DailyOccursEvery.Value))
+                End While
+            End If
+        End Function
+
+        ''' <summary>Looks ahead day by day within the duration, up to ten years.</summary>
+        Public Overrides Function GetNextRuntime(ByVal after As DateTime) As DateTime?
+            Dim day As Date = If(after.Date > DurationStartDate.Date, after.Date, DurationStartDate.Date)
+            Dim lastDay As Date = If(DurationEndDate, after.Date.AddYears(10)).Date
+            While day <= lastDay AndAlso day <= after.Date.AddYears(10)
+                If IsRunDay(day) Then
+                    For Each time As DateTime In TimesOfDay(day)
+                        If time > after AndAlso time >= DurationStartDate Then Return time
+                    Next
+                End If
+                day = day.AddDays(1)
+            End While
+            Return Nothing
+        End Function
     End Class
 
     Public Class ScheduleRecurrentDaily
@@ -89,6 +133,11 @@ Namespace ScheduleEngine
                        ByVal recursEveryPeriod As Integer, ByVal dailyFrequencyType As ScheduleDailyFrequencyType)
             MyBase.New(durationStartDate, durationEndDate, occursOnceTime, startTime, endTime, dailyOccursEvery, recursEveryPeriod, dailyFrequencyType)
         End Sub
+
+        ''' <summary>Every RecursEveryPeriod days from the start day.</summary>
+        Protected Overrides Function IsRunDay(ByVal day As Date) As Boolean
+            Return (day - DurationStartDate.Date).Days Mod Math.Max(1, RecursEveryPeriod) = 0
+        End Function
     End Class
 
     Public Class ScheduleRecurrentWeekly
@@ -105,6 +154,13 @@ Namespace ScheduleEngine
             MyBase.New(durationStartDate, durationEndDate, occursOnceTime, startTime, endTime, dailyOccursEvery, recursEveryPeriod, dailyFrequencyType)
             Me.SelectedDay = selectedDay
         End Sub
+
+        ''' <summary>The selected days of every RecursEveryPeriod weeks, the weeks starting on the start day's Sunday.</summary>
+        Protected Overrides Function IsRunDay(ByVal day As Date) As Boolean
+            Dim firstWeek As Date = DurationStartDate.Date.AddDays(-DurationStartDate.DayOfWeek)
+            Dim week As Integer = (day - firstWeek).Days \ 7
+            Return week Mod Math.Max(1, RecursEveryPeriod) = 0 AndAlso (SelectedDay And CType(1 << day.DayOfWeek, ScheduleDayOfWeek)) <> 0
+        End Function
     End Class
 
     Public Class ScheduleRecurrentMonthly
@@ -129,6 +185,29 @@ Namespace ScheduleEngine
             Me.MonthlyFrequencyType = monthlyFrequencyType
             Me.Week = week
         End Sub
+
+        ''' <summary>
+        ''' Every RecursEveryPeriod months from the start month: on day Day, or on the Week-th
+        ''' (First to Fourth, or Last) day of the month that is SelectedDay.
+        ''' </summary>
+        Protected Overrides Function IsRunDay(ByVal day As Date) As Boolean
+            Dim months As Integer = (day.Year - DurationStartDate.Year) * 12 + day.Month - DurationStartDate.Month
+            If months Mod Math.Max(1, RecursEveryPeriod) <> 0 Then Return False
+            If MonthlyFrequencyType = ScheduleMonthlyFrequencyType.Day Then Return day.Day = Me.Day
+            Dim matching As Date() = Enumerable.Range(1, Date.DaysInMonth(day.Year, day.Month)).
+                Select(Function(d) New Date(day.Year, day.Month, d)).Where(AddressOf IsSelectedDay).ToArray()
+            Dim index As Integer = If(Week = ScheduleWeekOrder.Last, matching.Length - 1, CInt(Week) - 1)
+            Return index < matching.Length AndAlso matching(index) = day
+        End Function
+
+        Private Function IsSelectedDay(ByVal day As Date) As Boolean
+            Select Case SelectedDay
+                Case ScheduleDayOfWeekEx.Day : Return True
+                Case ScheduleDayOfWeekEx.WeekDay : Return day.DayOfWeek <> DayOfWeek.Saturday AndAlso day.DayOfWeek <> DayOfWeek.Sunday
+                Case ScheduleDayOfWeekEx.WeekendDay : Return day.DayOfWeek = DayOfWeek.Saturday OrElse day.DayOfWeek = DayOfWeek.Sunday
+                Case Else : Return CInt(day.DayOfWeek) + 1 = CInt(SelectedDay)
+            End Select
+        End Function
     End Class
 
 End Namespace
