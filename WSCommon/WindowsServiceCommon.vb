@@ -95,7 +95,7 @@ Public MustInherit Class WindowsServiceCommon
 
     Protected Overrides Sub OnStart(ByVal args() As String)
         startDate = Date.Now
-        ScheduledTasks_Refreshed(Me, EventArgs.Empty)
+        LoadSchedulesAndSqlTasks()
         DBLogOnStart()
         engine.Start()
     End Sub
@@ -121,6 +121,10 @@ Public MustInherit Class WindowsServiceCommon
     ''' <summary>Reloads every schedule and the SQL tasks into the engine.</summary>
     Protected Overridable Sub ScheduledTasks_Refreshed(ByVal sender As Object, ByVal e As EventArgs) Handles scheduledTasksValue.Refreshed
         DACommonSettings.ClearCache()
+        LoadSchedulesAndSqlTasks()
+    End Sub
+
+    Private Sub LoadSchedulesAndSqlTasks()
         engine.UpdateSchedules(DataAccess.GetScheduleEx(Nothing))
         engine.UpdateActions(Of SQLScheduleAction)(DataAccess.GetSQLScheduleActions())
     End Sub

@@ -1,7 +1,7 @@
 // Stand-in for SQL Server: a small TDS 7.4 server on 127.0.0.1 that hands every SQL batch and RPC
 // on to PostgreSQL through Npgsql. It answers PRELOGIN without encryption, accepts any LOGIN7,
 // translates the T-SQL the project sends (see Translator) and returns each result set with the
-// SQL Server column types SqlClient reads (int, bigint, bit, datetime, float, nvarchar, varbinary).
+// SQL Server column types SqlClient reads (int, bigint, bit, datetime, float, nvarchar, varbinary; smallint goes as tinyint).
 // Settings: SQLSTANDIN_PORT (default 1433), SQLSTANDIN_PG (the Npgsql connection string).
 using System.Net;
 using System.Net.Sockets;

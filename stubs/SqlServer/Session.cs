@@ -8,7 +8,7 @@ namespace SqlServerStandIn;
 
 sealed class Session
 {
-    const byte SqlBatch = 0x01, Rpc = 0x03, Attention = 0x06, Login7 = 0x10, PreLogin = 0x12;
+    const byte SqlBatch = 0x01, Rpc = 0x03, Attention = 0x06, TransactionManager = 0x0E, Login7 = 0x10, PreLogin = 0x12;
     readonly TcpClient client;
     readonly NetworkStream stream;
     readonly NpgsqlDataSource source;
@@ -36,6 +36,7 @@ sealed class Session
                     case SqlBatch: Send(0x04, Execute(() => Batch(body), false)); break;
                     case Rpc: Send(0x04, Execute(() => RpcCall(body), true)); break;
                     case Attention: Send(0x04, Done(0x0020, 0, 0xFD)); break;
+                    case TransactionManager: Send(0x04, Execute(() => Transaction(body), false)); break;
                 }
             }
         }
@@ -166,6 +167,25 @@ sealed class Session
         string sql = TextAfterHeaders(body, out _);
         using var cmd = new NpgsqlCommand(Translator.Batch(sql), Connection());
         return Results(cmd, 0xFD);
+    }
+
+    /// <summary>
+    /// Begin, commit and rollback requests of a client transaction are acknowledged; the
+    /// statements still run each on its own. (Mono's ServiceHost.Open leaves an ambient
+    /// System.Transactions transaction on its thread that is never completed, so a real one would
+    /// hold that thread's writes back for good.)
+    /// </summary>
+    static byte[] Transaction(byte[] body)
+    {
+        int request = BitConverter.ToUInt16(body, BitConverter.ToInt32(body, 0));
+        var w = new TdsWriter();
+        var descriptor = BitConverter.GetBytes(1L);
+        byte type = request switch { 5 => 8, 7 => 9, 8 => 10, _ => throw new NotSupportedException($"Transaction manager request {request} is not supported.") };
+        w.Byte(0xE3); w.UShort(11); w.Byte(type);
+        if (type == 8) { w.Byte(8); w.Bytes(descriptor); w.Byte(0); }
+        else { w.Byte(0); w.Byte(8); w.Bytes(descriptor); }
+        w.Bytes(Done(0, 0, 0xFD));
+        return w.ToArray();
     }
 
     byte[] RpcCall(byte[] body)

@@ -9,7 +9,8 @@ sealed record TdsType(byte Code, byte Length, string Name)
 {
     public static TdsType Of(Type type, string name) => type switch
     {
-        _ when type == typeof(int) || type == typeof(short) => new TdsType(0x26, 4, name),
+        _ when type == typeof(int) => new TdsType(0x26, 4, name),
+        _ when type == typeof(short) => new TdsType(0x26, 1, name),
         _ when type == typeof(long) => new TdsType(0x26, 8, name),
         _ when type == typeof(bool) => new TdsType(0x68, 1, name),
         _ when type == typeof(double) || type == typeof(float) || type == typeof(decimal) => new TdsType(0x6D, 8, name),
@@ -81,6 +82,7 @@ sealed class TdsWriter
             Byte(column.Length);
             switch (column.Code)
             {
+                case 0x26 when column.Length == 1: Byte(Convert.ToByte(value)); break;
                 case 0x26 when column.Length == 4: Int(Convert.ToInt32(value)); break;
                 case 0x26: Long(Convert.ToInt64(value)); break;
                 case 0x68: Byte((byte)(Convert.ToBoolean(value) ? 1 : 0)); break;
