@@ -1,8 +1,10 @@
 #!/usr/bin/env bash
-# Starts PostgreSQL with the database (a fresh one, or with --keep the one there is) and the SQL
-# Server stand-in on 127.0.0.1:1433, unless the stand-in already answers there.
+# Starts PostgreSQL with the database and the SQL Server stand-in on 127.0.0.1:1433. Without
+# arguments the database is made afresh (and a running stand-in, whose sessions that ends, is
+# started anew); with --keep the database there is stays and a running stand-in is kept.
 set -euo pipefail
 cd "$(dirname "$0")/.."
+if [ "${1:-}" != --keep ] && pkill -f SqlServerStandIn.dll; then sleep 0.5; fi
 bash db/load.sh evtario "${1:-}"
 if ! (echo >/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
   [ -f stubs/SqlServer/bin/Debug/SqlServerStandIn.dll ] || dotnet build stubs/SqlServer/SqlServer.csproj -nologo -v q

@@ -5,12 +5,7 @@ cd "$(dirname "$0")/.."
 bash scripts/setup.sh || exit 1
 dotnet build EvtaRioServer.slnx -nologo -v q -clp:ErrorsOnly || exit 1
 
-bash db/load.sh >/dev/null || exit 1
-SQLSTANDIN_PG="Host=127.0.0.1;Username=evtario;Password=evtario;Database=evtario" \
-  dotnet stubs/SqlServer/bin/Debug/SqlServerStandIn.dll >/tmp/sqlstandin.log 2>&1 &
-standin=$!
-trap 'kill $standin 2>/dev/null' EXIT
-for _ in $(seq 50); do (echo >/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
+bash scripts/standin.sh >/dev/null || exit 1
 
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 export MONO_REGISTRY_PATH=$(mktemp -d)
