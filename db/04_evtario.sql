@@ -275,6 +275,7 @@ END $$;
 CREATE FUNCTION eb_InsertUpdateUserFingerprints(UserSys int, OrganizationSys int, Template1 bytea DEFAULT NULL, Template2 bytea DEFAULT NULL,
         Template3 bytea DEFAULT NULL, Image1 bytea DEFAULT NULL, Image2 bytea DEFAULT NULL, Image3 bytea DEFAULT NULL)
 RETURNS TABLE ("UserSys" int) LANGUAGE plpgsql AS $$
+#variable_conflict use_column
 BEGIN
     INSERT INTO UserFingerprints AS f VALUES ($1, $2, $3, $4, $5, $6, $7, $8)
         ON CONFLICT (UserSys, OrganizationSys) DO UPDATE SET Template1 = $3, Template2 = $4, Template3 = $5, Image1 = $6, Image2 = $7, Image3 = $8;

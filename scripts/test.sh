@@ -12,7 +12,10 @@ export MONO_REGISTRY_PATH=$(mktemp -d)
 export MONO_IOMAP=all
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/*.Tests.dll; do
-  out=$(xvfb-run -a mono "$runner" "$dll" -parallel none -noappdomain 2>&1); rc=$?
+  # A test project with its own App.config runs in an app domain that reads it; the others run
+  # in the runner's domain, where the entry assembly is the runner (DALogReport names its file so).
+  [ -f "$(dirname "$dll")/../../App.config" ] && domain= || domain=-noappdomain
+  out=$(xvfb-run -a mono "$runner" "$dll" -parallel none $domain 2>&1); rc=$?
   echo "$out"
   total=$(grep -oP 'Total: \K[0-9]+' <<<"$out" | tail -1); bad=$(grep -oP 'Failed: \K[0-9]+' <<<"$out" | tail -1)
   errors=$(grep -oP 'Errors: \K[0-9]+' <<<"$out" | tail -1)

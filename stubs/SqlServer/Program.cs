@@ -15,7 +15,7 @@ public static class Program
     {
         int port = int.Parse(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT") ?? "1433");
         string pg = Environment.GetEnvironmentVariable("SQLSTANDIN_PG")
-                    ?? "Host=127.0.0.1;Username=evtario;Password=evtario;Database=evtario";
+                    ?? "Host=127.0.0.1;Username=evtario;Password=evtario;Database=evtario;Include Error Detail=true";
         using var source = NpgsqlDataSource.Create(pg);
         var listener = new TcpListener(IPAddress.Loopback, port);
         listener.Start();

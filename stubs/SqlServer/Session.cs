@@ -166,7 +166,7 @@ sealed class Session
     {
         string sql = TextAfterHeaders(body, out _);
         using var cmd = new NpgsqlCommand(Translator.Batch(sql), Connection());
-        return Results(cmd, 0xFD);
+        return Results(cmd, 0xFD, sql);
     }
 
     /// <summary>
@@ -209,11 +209,13 @@ sealed class Session
         }
 
         NpgsqlCommand cmd;
+        string source = proc;
         if (proc == null)
         {
             string statement = (string)parameters[0].Value;
             var values = parameters.Skip(2).ToList();
             cmd = new NpgsqlCommand(Translator.Statement(statement, values.Select(p => p.Name).ToList()), Connection());
+            source = statement;
             foreach (var p in values) cmd.Parameters.Add(new NpgsqlParameter { Value = p.Value ?? DBNull.Value });
         }
         else
@@ -224,7 +226,7 @@ sealed class Session
         }
         using (cmd)
         {
-            var result = Results(cmd, 0xFF);
+            var result = Results(cmd, 0xFF, source);
             var w = new TdsWriter();
             w.Bytes(result);
             w.Byte(0x79); w.Int(0);
@@ -233,8 +235,12 @@ sealed class Session
         }
     }
 
-    /// <summary>Every result set of the command, each closed by a DONE of the given token (0xFF: DONEINPROC).</summary>
-    static byte[] Results(NpgsqlCommand cmd, byte doneToken)
+    /// <summary>
+    /// Every result set of the command, each closed by a DONE of the given token (0xFF: DONEINPROC).
+    /// PostgreSQL folds unquoted names to lower case, so a column takes the spelling its name has
+    /// in the statement, as SQL Server would give it.
+    /// </summary>
+    static byte[] Results(NpgsqlCommand cmd, byte doneToken, string sql)
     {
         var w = new TdsWriter();
         using var reader = cmd.ExecuteReader();
@@ -244,7 +250,7 @@ sealed class Session
             long rows = 0;
             if (hasColumns)
             {
-                var columns = Enumerable.Range(0, reader.FieldCount).Select(i => TdsType.Of(reader.GetFieldType(i), reader.GetName(i))).ToArray();
+                var columns = Enumerable.Range(0, reader.FieldCount).Select(i => TdsType.Of(reader.GetFieldType(i), Spelling(reader.GetName(i), sql))).ToArray();
                 w.ColumnMetadata(columns);
                 while (reader.Read())
                 {
@@ -260,6 +266,14 @@ sealed class Session
         var all = w.ToArray();
         if (doneToken == 0xFD) ClearMoreOnLastDone(all);
         return all;
+    }
+
+    static string Spelling(string name, string sql)
+    {
+        if (name != name.ToLowerInvariant()) return name;
+        var written = System.Text.RegularExpressions.Regex.Match(sql, @"\b" + System.Text.RegularExpressions.Regex.Escape(name) + @"\b",
+                                                                 System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        return written.Success ? written.Value : name;
     }
 
     /// <summary>The last DONE of a batch tells the client that nothing follows.</summary>
