@@ -288,7 +288,7 @@ Public Class ChatService
                     newMsg.IsAckEnabled = False
                     newMsg.TimeStamp = DateTime.Now
                     newMsg.ChatVersion = msg.ChatVersion
-                    SendMessage(newMsg)
+                    SendMessageInternal(socket, newMsg)
                 End If
                 HandleTrackingMessages(msg)
             Next
