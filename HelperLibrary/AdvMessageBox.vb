@@ -1,6 +1,14 @@
 Imports System.Text
 Imports System.Windows.Forms
 
+''' <summary>The icon of a message; Err is the same as Error.</summary>
+Public Enum AdvMessageBoxIcon
+    Information
+    Warning
+    [Error]
+    Err = [Error]
+End Enum
+
 ''' <summary>
 ''' Message boxes for errors, and the text they show for an exception.
 ''' </summary>

@@ -9,4 +9,10 @@ Public Class AssemblyDetails
         If product Is Nothing OrElse String.IsNullOrEmpty(product.Product) Then Return asm.GetName().Name
         Return product.Product
     End Function
+
+    ''' <summary>The AssemblyCopyright text, or an empty string.</summary>
+    Public Shared Function GetCopyRightsDetail(ByVal asm As Assembly) As String
+        Dim copyright As AssemblyCopyrightAttribute = asm.GetCustomAttribute(Of AssemblyCopyrightAttribute)()
+        Return If(copyright Is Nothing, String.Empty, copyright.Copyright)
+    End Function
 End Class

@@ -29,3 +29,11 @@ Public Class ExtendedGraphics
         Return If(digits.Length <= 6, Color.FromArgb(255, Color.FromArgb(argb)), Color.FromArgb(argb))
     End Function
 End Class
+
+''' <summary>The schedule types as the schedule list names them; the values are the ScheduleTypeSys ids.</summary>
+Public Enum FETScheduleType
+    NoSchedule = 0
+    Startup = 1
+    RunOnce = 2
+    Recurrent = 3
+End Enum

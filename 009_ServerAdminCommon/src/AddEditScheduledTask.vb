@@ -174,7 +174,7 @@ Public Class AddEditScheduledTask
 
         If blnChanged Then
 
-            If MessageBox.Show("Are you sure you want to lose your changes?", "Confirm Cancel", MessageBoxButtons.YesNo, PriroVel.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
+            If MessageBox.Show("Are you sure you want to lose your changes?", "Confirm Cancel", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
                 blnCancelClose = True
             Else
                 blnChanged = False
@@ -510,7 +510,7 @@ Public Class AddEditScheduledTask
             ' Changing a system task needs explicit confirmation. Answering No leaves the dialog
             ' open with the edits kept.
             If isBuiltIn Then
-                If MessageBox.Show("Are you sure you want to change this system task?", "Save", MessageBoxButtons.YesNo, PriroVel.Warning) = System.Windows.Forms.DialogResult.No Then
+                If MessageBox.Show("Are you sure you want to change this system task?", "Save", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.No Then
                     Exit Sub
                 End If
             End If
@@ -695,12 +695,12 @@ Public Class AddEditScheduledTask
             ' below must all go through the same connection in current. Text run on another
             ' session would be executed for real, not just parsed. The SET statements get a fixed
             ' 60-second timeout; only the user's text uses the typed value.
-            DataAccess.ExecuteCommandEx(current, commandText.ToString(), True, True, 60)
+            DACommon.DataAccess.ExecuteCommandEx(current, commandText.ToString(), True, True, 60)
 
             commandText = New System.Text.StringBuilder(SHTB.Text)
 
 
-            DataAccess.ExecuteCommandEx(current, commandText.ToString(), True, True, defaultTimeout.Value)
+            DACommon.DataAccess.ExecuteCommandEx(current, commandText.ToString(), True, True, defaultTimeout.Value)
 
 
         Catch ex As Exception
@@ -714,7 +714,7 @@ Public Class AddEditScheduledTask
             ' in the Finally block.
             If Not current Is Nothing AndAlso current.State <> ConnectionState.Closed Then
                 commandText = New System.Text.StringBuilder(" SET PARSEONLY OFF ")
-                DataAccess.ExecuteCommandEx(current, commandText.ToString(), True, True, 60)
+                DACommon.DataAccess.ExecuteCommandEx(current, commandText.ToString(), True, True, 60)
 
                 current.Close()
             End If

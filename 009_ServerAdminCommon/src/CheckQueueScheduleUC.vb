@@ -38,7 +38,7 @@ Public Class CheckQueueScheduleUC
         btnSchedules.Enabled = False
         tbSchedule.Clear()
         arlParameters = New ArrayList(Of Item)
-        arlParameters.Add(New Item("ScheduleActionTypeSys", CType(ScheduleType.ScheduleCheckQueue, Integer)))
+        arlParameters.Add(New Item("ScheduleActionTypeSys", CType(CommonDataAccess.ScheduleActionType.DispatchQueue, Integer)))
         dsData = CommonData.DataAccess.GetScheduleAction(arlParameters, True)
         ' Only the first schedule action of the check-queue type is used.
         If Not dsData Is Nothing Then 'just take the first one

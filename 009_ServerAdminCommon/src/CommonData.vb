@@ -5,24 +5,24 @@ Imports System.Threading
 Imports DACommon
 Imports HelperLibrary
 
-Public Class CommonData
-    Private Shared ServiceInfoField As ServiceInfoService.ServiceInfoClient
-    Public Shared MainFormObj As MainForm
-    Private Shared _dataAcess As CommonDataAccess
-    Public Shared CustomActions As ICustomActions
-    Private Shared ServiceSelectorObj As SelectServiceForm
-    Public Shared Controller As AdvServiceController
-    Public Shared BaseUri As Uri
-    Private Shared serviceFormObj As ServiceForm
-    Private Shared aboutFormObj As AboutForm
-    Private Shared settingFormObj As SettingsForm
-    Private Shared schedulesFormObj As SchedulesListForm
-    Private Shared splashFormObj As FormSplash
-    Public Shared SuperUser As Boolean
-    Public Shared SuperDebugMode As Boolean
-    Private Shared serviceStatusField As String = String.Empty
+Public Module CommonData
+    Private ServiceInfoField As ServiceInfoService.ServiceInfoClient
+    Public MainFormObj As MainForm
+    Private _dataAcess As CommonDataAccess
+    Public CustomActions As ICustomActions
+    Private ServiceSelectorObj As SelectServiceForm
+    Public Controller As AdvServiceController
+    Public BaseUri As Uri
+    Private serviceFormObj As ServiceForm
+    Private aboutFormObj As AboutForm
+    Private settingFormObj As SettingsForm
+    Private schedulesFormObj As SchedulesListForm
+    Private splashFormObj As FormSplash
+    Public SuperUser As Boolean
+    Public SuperDebugMode As Boolean
+    Private serviceStatusField As String = String.Empty
 
-    Public Shared Property ServiceStatus() As String
+    Public Property ServiceStatus() As String
         Get
             Return serviceStatusField
         End Get
@@ -31,7 +31,7 @@ Public Class CommonData
         End Set
     End Property
 
-    Public Shared ReadOnly Property ServiceInfo() As ServiceInfoService.IServiceInfo
+    Public ReadOnly Property ServiceInfo() As ServiceInfoService.IServiceInfo
         Get
             ' This returns Nothing whenever the service is not running, so callers must check
             ' for Nothing. Controller must already be set by SetServiceCommonData, or this
@@ -48,9 +48,9 @@ Public Class CommonData
         End Get
     End Property
 
-    Public Shared Event SettingFormClosed As EventHandler
+    Public Event SettingFormClosed As EventHandler
 
-    Public Shared ReadOnly Property SplashForm() As FormSplash
+    Public ReadOnly Property SplashForm() As FormSplash
         Get
             Return splashFormObj
         End Get
@@ -59,7 +59,7 @@ Public Class CommonData
     ''' <summary>
     ''' The result is always a String, though it is returned as Object.
     ''' </summary>
-    Public Shared Function GenerateWindowTitle(ByVal wnd As ServerForm, Optional ByVal productName As String = Nothing, Optional ByVal serviceName As String = Nothing) As Object
+    Public Function GenerateWindowTitle(ByVal wnd As ServerForm, Optional ByVal productName As String = Nothing, Optional ByVal serviceName As String = Nothing) As Object
         Dim formTitle As String
         Dim displayName As String
         If productName Is Nothing Then
@@ -92,7 +92,7 @@ Public Class CommonData
         Return formTitle.Trim()
     End Function
 
-    Public Shared Property ServiceSelectorForm() As SelectServiceForm
+    Public Property ServiceSelectorForm() As SelectServiceForm
         Get
             Return ServiceSelectorObj
         End Get
@@ -101,7 +101,7 @@ Public Class CommonData
         End Set
     End Property
 
-    Public Shared Sub OpenServiceForm()
+    Public Sub OpenServiceForm()
         Try
             ' A positive result means an existing window of this kind was restored, so no form
             ' is created here.
@@ -129,7 +129,7 @@ Public Class CommonData
         End Try
     End Sub
 
-    Public Shared Sub OpenAboutForm()
+    Public Sub OpenAboutForm()
         Try
             If aboutFormObj IsNot Nothing AndAlso Not aboutFormObj.IsDisposed Then
                 aboutFormObj.Activate()
@@ -142,7 +142,7 @@ Public Class CommonData
         End Try
     End Sub
 
-    Public Shared Sub OpenSettingsForm(Optional ByVal ShowModal As Boolean = True)
+    Public Sub OpenSettingsForm(Optional ByVal ShowModal As Boolean = True)
         Try
             If ApplicationStarter.RestoreAndActivateWindow(ServerForm.Settings) > 0 Then
                 Return
@@ -169,7 +169,7 @@ Public Class CommonData
         End Try
     End Sub
 
-    Public Shared Sub OpenSplashForm()
+    Public Sub OpenSplashForm()
         Try
             If splashFormObj IsNot Nothing AndAlso Not splashFormObj.IsDisposed Then
                 splashFormObj.Activate()
@@ -201,12 +201,12 @@ Public Class CommonData
         End Try
     End Sub
 
-    Public Shared Sub RaiseEventSettingFormClosed()
+    Public Sub RaiseEventSettingFormClosed()
         ' A shared event has no instance, so the sender is a new Object.
         RaiseEvent SettingFormClosed(New Object, EventArgs.Empty)
     End Sub
 
-    Public Shared Sub StartTrayProcess()
+    Public Sub StartTrayProcess()
         Try
             If Not DataAccess.Settings.ShowInTray Then
                 Return
@@ -230,7 +230,7 @@ Public Class CommonData
         End Try
     End Sub
 
-    Public Shared Sub OpenSchedulesForm()
+    Public Sub OpenSchedulesForm()
         Try
             If schedulesFormObj IsNot Nothing AndAlso Not schedulesFormObj.IsDisposed Then
                 schedulesFormObj.Activate()
@@ -247,7 +247,7 @@ Public Class CommonData
         End Try
     End Sub
 
-    Public Shared Sub SetDefaultFonts(ByVal targetForm As Form)
+    Public Sub SetDefaultFonts(ByVal targetForm As Form)
         If targetForm.Controls Is Nothing Then
             Return
         End If
@@ -267,7 +267,7 @@ Public Class CommonData
         Next
     End Sub
 
-    Public Shared Sub SetDefaultFonts(ByVal targetUserControl As UserControl)
+    Public Sub SetDefaultFonts(ByVal targetUserControl As UserControl)
         If targetUserControl.Controls Is Nothing Then
             Return
         End If
@@ -285,7 +285,7 @@ Public Class CommonData
         Next
     End Sub
 
-    Public Shared Property ReportError() As HelperLibrary.ReportError
+    Public Property ReportError() As HelperLibrary.ReportError
         Get
             Return CType(reportError_Renamed, HelperLibrary.ReportError)
         End Get
@@ -300,9 +300,9 @@ Public Class CommonData
 
         End Set
     End Property
-    Private Shared reportError_Renamed As Object = New HelperLibrary.ReportError()
+    Private reportError_Renamed As Object = New HelperLibrary.ReportError()
 
-    Public Shared Property DataAccess() As CommonDataAccess
+    Public Property DataAccess() As CommonDataAccess
         Get
             Return _dataAcess
         End Get
@@ -311,7 +311,7 @@ Public Class CommonData
         End Set
     End Property
 
-    Public Shared Sub SetServiceCommonData(ByVal serviceName As String, Optional ByVal skipWCFConnectionData As Boolean = False)
+    Public Sub SetServiceCommonData(ByVal serviceName As String, Optional ByVal skipWCFConnectionData As Boolean = False)
         Controller = New AdvServiceController(serviceName)
         BaseUri = New Uri(String.Format("net.pipe://localhost/{0}", Controller.DisplayName))
 
@@ -338,7 +338,7 @@ Public Class CommonData
     ''' The instance name is the text after the first hyphen. For example, "Svc-North" and
     ''' "Svc-North-2" both give "North". A name with no hyphen gives the machine name.
     ''' </summary>
-    Public Shared Function GetInstanceName() As String
+    Public Function GetInstanceName() As String
         Dim tmpSrvName As String = CustomActions.GetServiceName(Controller.DisplayName)
         Dim nameArr() As String = tmpSrvName.Split("-"c)
 
@@ -349,7 +349,7 @@ Public Class CommonData
         End If
     End Function
 
-    Public Shared Sub SetWCFAndConnectionData()
+    Public Sub SetWCFAndConnectionData()
         Try
             SuperDebugMode = ServiceInfo.GetSuperDebugMode()
         Catch ex As CommunicationException
@@ -368,7 +368,7 @@ Public Class CommonData
         CustomActions.SetServiceSpecificData()
     End Sub
 
-    Public Shared Sub ClearServiceCommonData()
+    Public Sub ClearServiceCommonData()
         ' Until SetServiceCommonData runs again, ServiceInfo and GetInstanceName throw,
         ' because both read Controller.
         Controller = Nothing
@@ -379,17 +379,17 @@ Public Class CommonData
         ClearWCFData()
     End Sub
 
-    Public Shared Sub ClearWCFData()
+    Public Sub ClearWCFData()
         SuperDebugMode = False
         SuperUser = False
         CustomActions.ClearServiceSpecificData()
     End Sub
 
-    Public Shared Sub OpenHelp(ByVal page As String, ByVal helpFile As String)
+    Public Sub OpenHelp(ByVal page As String, ByVal helpFile As String)
         ' For example, page "intro.htm" in "C:\h.chm" gives ms-its:C:\h.chm::/intro.htm, which
         ' is opened by the HTML Help viewer.
         Dim str As String = String.Format("ms-its:{0}::/{1}", helpFile, page)
         DALogReport.WriteLine("[Help]: " & str, False)
         Process.Start("hh.exe", str)
     End Sub
-End Class
+End Module

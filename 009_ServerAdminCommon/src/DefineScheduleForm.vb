@@ -148,7 +148,7 @@ Public Class DefineScheduleForm
                 ' A built-in schedule keeps its name, since the name box is disabled on load. Its
                 ' other settings can still be saved after this confirmation.
                 If isBuiltIn Then
-                    If MessageBox.Show("Are you sure you want to change this system schedule?", "Save", MessageBoxButtons.YesNo, PriroVel.Exclamation) = DialogResult.No Then
+                    If MessageBox.Show("Are you sure you want to change this system schedule?", "Save", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If
@@ -385,7 +385,7 @@ Public Class DefineScheduleForm
         cancel = e.Cancel
 
         If bCheck Then
-            If MessageBox.Show("Are you sure you want to lose your changes?", "Confirm Cancel", MessageBoxButtons.YesNo, PriroVel.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
+            If MessageBox.Show("Are you sure you want to lose your changes?", "Confirm Cancel", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                 cancel = True
             Else
                 ' Clears the flag so a later close does not ask the same question again.

@@ -150,7 +150,7 @@ Public Class EmailSettingsUC
                 ' the outer handler.
                 CheckDns(txtSMTPServer.Text)
             Catch x As Net.Sockets.SocketException
-                MessageBox.Show("Mail Server not found", "Error", MessageBoxButtons.OK, PriroVel.Error)
+                MessageBox.Show("Mail Server not found", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End Try
             ' Uses the current, unsaved field values, so settings can be tested before saving.
@@ -166,7 +166,7 @@ Public Class EmailSettingsUC
             mail.Subject = CommonData.CustomActions.ApplicationName & " E-Mail Test"
             mail.Body = "This is a test e-mail to confirm your SMTP settings and your notifications e-mail is valid"
             mSmtpClient.Send(mail)
-            MessageBox.Show("A mail has been sent to the notification email address successfully", "Success", MessageBoxButtons.OK, PriroVel.Information)
+            MessageBox.Show("A mail has been sent to the notification email address successfully", "Success", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
             AdvMessageBoxExt.Show(ex, "Error", HelperLibrary.AdvMessageBoxIcon.Error, True)
         End Try

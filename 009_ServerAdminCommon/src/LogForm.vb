@@ -270,7 +270,7 @@ Partial Public Class LogForm
             Dim selector As New ArrayList(Of Item)
             Dim intLogHeaderType As Integer
             If cbLogHeaderType.SelectedItemTag Is Nothing Then
-                MessageBox.Show("Please select Log Type first.", "Error", MessageBoxButtons.OK, PriroVel.Error)
+                MessageBox.Show("Please select Log Type first.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
             If cbLogHeaderType.SelectedItem Is Nothing Then Exit Sub
@@ -652,11 +652,11 @@ Partial Public Class LogForm
         Try
             Dim Records As DataSet
             If cbLogHeaderType.SelectedItemTag Is Nothing Then
-                MessageBox.Show("Please select Log Type first.", "Error", MessageBoxButtons.OK, PriroVel.Error)
+                MessageBox.Show("Please select Log Type first.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
             If tvLog.ItemsCount = 0 Then
-                MessageBox.Show("There is no log to export", "Error", MessageBoxButtons.OK, PriroVel.Error)
+                MessageBox.Show("There is no log to export", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
             ' The suggested name takes the form "Log of <type> from MMddyyyy to MMddyyyy".
@@ -684,7 +684,7 @@ Partial Public Class LogForm
                 ' The writer is never closed. Flush pushes its buffer into the stream before the
                 ' Finally disposes the stream.
                 writer.Flush()
-                MessageBox.Show("File Saved Successfully", "Success", MessageBoxButtons.OK, PriroVel.Information)
+                MessageBox.Show("File Saved Successfully", "Success", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         Catch ex As Exception
             AdvMessageBoxExt.Show(ex)
@@ -725,7 +725,7 @@ Partial Public Class LogForm
     Private Sub CheckBoxEnableLogType_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkEnableLogType.CheckedChanged
         Try
             If cbLogHeaderType.SelectedItemTag Is Nothing Then
-                MessageBox.Show("Please select Log Type first.", "Error", MessageBoxButtons.OK, PriroVel.Error)
+                MessageBox.Show("Please select Log Type first.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 

@@ -488,7 +488,7 @@ Public Class MainForm
         Try
             ' A Nothing sender means the call came from the timer, so the confirmation prompt is
             ' skipped.
-            If sender Is Nothing OrElse MessageBox.Show("Are you sure you want to close all open forms and open the select service form?", Application.ProductName, MessageBoxButtons.YesNo, PriroVel.Exclamation, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
+            If sender Is Nothing OrElse MessageBox.Show("Are you sure you want to close all open forms and open the select service form?", Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
                 OpenSelectServiceForm = True
                 Dim mainHandle = ServiceSelectorForm.Handle
                 ' Disposes every open form except the service selector until it is the only one

@@ -296,7 +296,7 @@ Public Class SQLTasksUC
                 Exit Sub
             End If
 
-            If MessageBox.Show("Are you sure you want to delete this SQL task?", "Confirm Delete SQL Task", MessageBoxButtons.YesNo, PriroVel.Question) = DialogResult.Yes Then
+            If MessageBox.Show("Are you sure you want to delete this SQL task?", "Confirm Delete SQL Task", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 Dim scheduleActionSys As Integer
                 Dim conditions As ArrayList(Of Item)
 
@@ -474,7 +474,7 @@ Public Class SQLTasksUC
                 ' compared case-insensitively. Changing one needs an explicit confirmation.
                 isSystemTask = (String.Compare(ListViewSQLTasks.Items(ListViewSQLTasks.SelectedIndices(0)).SubItems(ColumnHeaderIsBuiltIn.Index).Text, "Yes", True) = 0)
 
-                If isSystemTask AndAlso MessageBox.Show("Are you sure you want to change this system task?", "Save", MessageBoxButtons.YesNo, PriroVel.Exclamation) = DialogResult.No Then Exit Sub
+                If isSystemTask AndAlso MessageBox.Show("Are you sure you want to change this system task?", "Save", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.No Then Exit Sub
             End If
 
             updatedFields = New ArrayList(Of Item)

@@ -87,7 +87,7 @@ Public Class SchedulesListForm
             ' does nothing and shows no message. Built-in rows are kept from deletion only by the
             ' disabled button and menu item.
             If ListViewSchedules.SelectedItems.Count = 1 Then
-                If MessageBox.Show("Are you sure you want to delete the Schedule named '" & ListViewSchedules.SelectedItems(0).Text & "' and all of it's related details?", "Confirm Delete", MessageBoxButtons.YesNo, PriroVel.Question) = Windows.Forms.DialogResult.Yes Then
+                If MessageBox.Show("Are you sure you want to delete the Schedule named '" & ListViewSchedules.SelectedItems(0).Text & "' and all of it's related details?", "Confirm Delete", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                     Dim al As ArrayList(Of Item) = New ArrayList(Of Item)
                     al.Add(New Item("ScheduleSys", ListViewSchedules.SelectedItems(0).Tag))
                     DataAccess.DeleteSchedule(al)

@@ -108,7 +108,7 @@ Public Class SelectServiceForm
         ElseIf ApplicationStarter.OpenDBLog Then
             ' On first run the log cannot be opened, so the whole application exits.
             If CommonData.DataAccess.Settings.FirstRun Then
-                MessageBox.Show("Please adjust your Settings first.", "Open Active Log", MessageBoxButtons.OK, PriroVel.Warning)
+                MessageBox.Show("Please adjust your Settings first.", "Open Active Log", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Application.Exit()
             Else
                 CommonData.CustomActions.OpenDBLogForm()

@@ -133,7 +133,7 @@ Public Partial Class ServiceForm
         ' Starts from the incoming value, so a close that is already cancelled stays cancelled.
         Dim flag = e.Cancel
         If blnChanged Then
-            If MessageBox.Show("Are you sure you want to lose your changes?", "Confirm Cancel", MessageBoxButtons.YesNo, PriroVel.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
+            If MessageBox.Show("Are you sure you want to lose your changes?", "Confirm Cancel", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then
                 flag = True
             Else
                 ' Cleared on Yes, so the question is not asked again for this close.

@@ -142,7 +142,7 @@ Public Class SettingsForm
             If blnChangedTmp Then
                 blnWarnedForChanges = True
                 If MessageBox.Show("Are you sure you want to lose your changes?", "Confirm Cancel", _
-                    MessageBoxButtons.YesNo, PriroVel.Question, MessageBoxDefaultButton.Button2) _
+                    MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) _
                     = Windows.Forms.DialogResult.No Then
 
                     oldVal = True

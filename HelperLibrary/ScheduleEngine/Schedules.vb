@@ -12,7 +12,7 @@ Namespace ScheduleEngine
     End Class
 
     ''' <summary>A schedule, ordered by ScheduleID.</summary>
-    Public MustInherit Class ScheduleBase
+    Partial Public MustInherit Class ScheduleBase
         Implements IComparable
 
         Public Property ScheduleID As Integer
