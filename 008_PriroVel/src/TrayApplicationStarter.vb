@@ -115,7 +115,7 @@ Public Class TrayApplicationStarter
 
                     Application.Run(My.Forms.TrayIconForm)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, ApplicationType.ToString(), MessageBoxButtons.OK, PriroVel.Error)
+                    MessageBox.Show(ex.Message, ApplicationType.ToString(), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Finally
                     ' ReleaseMutex must be called on the thread that acquired it, which is this
                     ' one.

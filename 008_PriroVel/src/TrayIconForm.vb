@@ -468,7 +468,7 @@ Public Class TrayIconForm
         Try
             ' A result of zero or less is taken as no existing window restored, and the admin
             ' program is launched instead.
-            Dim successRetVal As Integer = RestoreAndActivateWindow(ServerForm.DBLog)
+            Dim successRetVal As Integer = RestoreAndActivateWindow(ServerForm.ActiveLog)
             If successRetVal <= 0 Then
                 LaunchAdminExe("-dblog")
             End If
@@ -512,7 +512,7 @@ Public Class TrayIconForm
 
     Private Sub ToolStripMenuItemSettingsTray_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripMenuItemSettingsTray.Click
         Try
-            Dim successRetVal As Integer = RestoreAndActivateWindow(ServerForm.ServerSettings)
+            Dim successRetVal As Integer = RestoreAndActivateWindow(ServerForm.Settings)
             If successRetVal <= 0 Then
                 LaunchAdminExe("-opensettings")
             End If
@@ -526,7 +526,7 @@ Public Class TrayIconForm
     ''' </summary>
     Private Sub ToolStripMenuItemOpenTray_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripMenuItemOpenTray.Click, NotifyIconApplication.DoubleClick, TitleToolStripMenuItem.Click
         Try
-            Dim successRetVal As Integer = RestoreAndActivateWindow(ServerForm.MainReports)
+            Dim successRetVal As Integer = RestoreAndActivateWindow(ServerForm.Main)
             If successRetVal <= 0 Then
                 LaunchAdminExe("-openmain")
             End If

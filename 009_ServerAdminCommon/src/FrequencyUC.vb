@@ -10,7 +10,7 @@ Public Class FrequencyUC
          Return cbOccurance.SelectedValue
       End Get
       Set(ByVal value As ScheduleRecurrentType)
-         cbOccurance.SelectedValue = value
+         cbOccurance.SelectedValue = CInt(value)
       End Set
    End Property
 
