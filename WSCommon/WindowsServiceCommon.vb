@@ -1,4 +1,5 @@
 Imports System.Configuration
+Imports System.ServiceModel
 Imports System.ServiceProcess
 Imports DACommon
 Imports HelperLibrary
@@ -6,9 +7,11 @@ Imports HelperLibrary.ScheduleEngine
 
 ''' <summary>
 ''' The base of the maker's Windows services. OnStart loads the schedules and the SQL tasks into
-''' the schedule engine, writes the start log and starts the engine; a refresh of ScheduledTasks
-''' reloads them; each run of an action is recorded in the database. OnStop calls every
-''' CloseWrapper and stops the engine. A derived service names its settings and data access.
+''' the schedule engine (the check-queue action doing the work of the dispatch queue), opens the
+''' admin program's endpoints ServiceInfo, ScheduledTasks and DispatchQueue under BaseAddress,
+''' writes the start log and starts the engine; a refresh of ScheduledTasks reloads them; each run
+''' of an action is recorded in the database. OnStop calls every CloseWrapper and stops the engine.
+''' A derived service names its settings and data access.
 ''' </summary>
 Public MustInherit Class WindowsServiceCommon
     Inherits ServiceBase
@@ -19,12 +22,20 @@ Public MustInherit Class WindowsServiceCommon
     Private WithEvents scheduledTasksValue As ScheduledTasks
     Private WithEvents engine As Engine
     Private serviceInfoValue As ServiceInfo
+    Private dispatchQueueValue As DispatchQueue
 
     Protected Sub New()
         scheduledTasksValue = New ScheduledTasks(Me)
         engine = scheduledTasksValue.Engine
         serviceInfoValue = New ServiceInfo(Me)
+        dispatchQueueValue = New DispatchQueue(Me)
     End Sub
+
+    Public ReadOnly Property DispatchQueue As DispatchQueue
+        Get
+            Return dispatchQueueValue
+        End Get
+    End Property
 
     Public ReadOnly Property DataAccess As CommonDataAccess
         Get
@@ -96,8 +107,24 @@ Public MustInherit Class WindowsServiceCommon
     Protected Overrides Sub OnStart(ByVal args() As String)
         startDate = Date.Now
         LoadSchedulesAndSqlTasks()
+        OpenHost(serviceInfoValue, GetType(IServiceInfo), "ServiceInfo")
+        OpenHost(scheduledTasksValue, GetType(IScheduledTasks), "ScheduledTasks")
+        OpenHost(dispatchQueueValue, GetType(IDispatchJobsService), "DispatchQueue")
         DBLogOnStart()
         engine.Start()
+    End Sub
+
+    ''' <summary>Hosts one of the admin program's services at BaseAddress/name; a host that fails to open is logged.</summary>
+    Private Sub OpenHost(ByVal service As Object, ByVal contract As Type, ByVal name As String)
+        Try
+            Dim host As New ServiceHost(service)
+            host.AddServiceEndpoint(contract, New NetNamedPipeBinding(), BaseAddress & "/" & name)
+            host.Open()
+            CloseWrapperList.Add(AddressOf host.Close)
+        Catch ex As Exception
+            DALogReport.WriteLine(ex)
+            DataAccess.ReportAnomaly(ex)
+        End Try
     End Sub
 
     Protected Overrides Sub OnStop()
@@ -127,6 +154,11 @@ Public MustInherit Class WindowsServiceCommon
     Private Sub LoadSchedulesAndSqlTasks()
         engine.UpdateSchedules(DataAccess.GetScheduleEx(Nothing))
         engine.UpdateActions(Of SQLScheduleAction)(DataAccess.GetSQLScheduleActions())
+        Dim checks As ArrayListSlim(Of IScheduleAction) = DataAccess.GetDispatchQueueScheduleAction()
+        For Each check As ScheduleAction In checks
+            check.ActionWork = AddressOf dispatchQueueValue.CheckQueue
+        Next
+        engine.UpdateActions(Of DispatchQueueScheduleAction)(checks)
     End Sub
 
     ''' <summary>Records a finished run of an action: its history row and last run time.</summary>
