@@ -803,8 +803,7 @@ Public Class CommonDataAccess
 
                         tmpdt = r.Field(Of DateTime?)("DailyOccursOnceTime")
 
-                        ' The whole tick count becomes the TimeSpan, so the value is a time of day
-                        ' only when the stored date part carries no days.
+                        ' Only the time of day is kept; the stored date part is just its carrier.
                         If tmpdt.HasValue Then
                             Dim nt As DateTime = r.Field(Of DateTime?)("DailyOccursOnceTime").Value
                             Dim tmpts As TimeSpan = nt.TimeOfDay
