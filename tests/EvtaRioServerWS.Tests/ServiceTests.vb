@@ -55,7 +55,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub TheServiceStartsLogsListensRunsItsSqlTasksAndStops()
-        Dim started As Date = Date.Now.AddSeconds(-1)
+        Dim before As Object = Scalar("SELECT coalesce(max(LogLineSys), 0) FROM LogLines")
         Dim schedule As Object = Scalar(String.Format("INSERT INTO Schedules (ScheduleName, ScheduleTypeSys, RunOnceLaunchDateTime) VALUES ('soon', 2, '{0:yyyy-MM-dd HH:mm:ss}') RETURNING ScheduleSys", Date.Now.AddSeconds(12)))
         Dim task As Object = Scalar(String.Format("INSERT INTO ScheduleActions (ScheduleActionName, ScheduleActionTypeSys, Command, ScheduleSys) VALUES ('mark', 3, 'UPDATE Sites SET SiteShortName = ''marked'' WHERE SiteSys = 100000', {0}) RETURNING ScheduleActionSys", schedule))
         Dim bin As String = Path.GetDirectoryName(GetType(EvtaRioServerService).Assembly.Location)
@@ -64,7 +64,7 @@ Public Class ServiceTests
         start.UseShellExecute = False
         Dim service As Process = Process.Start(start)
         Try
-            Assert.True(Until(Function() CInt(Scalar(String.Format("SELECT count(*) FROM LogLines WHERE LogLineName = 'Windows Service Started' AND Runtime >= '{0:yyyy-MM-dd HH:mm:ss}'", started))) = 3, 60))
+            Assert.True(Until(Function() CInt(Scalar(String.Format("SELECT count(*) FROM LogLines WHERE LogLineName = 'Windows Service Started' AND LogLineSys > {0}", before))) = 3, 60))
             Assert.True(Until(AddressOf ChatAnswers, 20))
             Assert.True(Until(Function() Scalar("SELECT LastRuntime FROM ScheduleActions WHERE ScheduleActionSys = " & CStr(task)) IsNot DBNull.Value, 40))
             Assert.Equal("marked", Scalar("SELECT SiteShortName FROM Sites WHERE SiteSys = 100000"))
@@ -73,7 +73,7 @@ Public Class ServiceTests
             Assert.True(service.WaitForExit(30000))
         End Try
         Assert.False(ChatAnswers())
-        Assert.Equal(1, CInt(Scalar(String.Format("SELECT count(*) FROM LogLines WHERE LogLineName = 'Chat Service is stopped' AND Runtime >= '{0:yyyy-MM-dd HH:mm:ss}'", started))))
+        Assert.Equal(1, CInt(Scalar(String.Format("SELECT count(*) FROM LogLines WHERE LogLineName = 'Chat Service is stopped' AND LogLineSys > {0}", before))))
     End Sub
 
     <Fact>
