@@ -123,34 +123,25 @@ Public Class AdminServiceTests
         Dim address As String = String.Format("net.tcp://localhost:{0}/EvtaRioServer/ScheduledTasks", New Random().Next(30000, 40000))
         Dim host As New ServiceHost(service.ScheduledTasks)
         host.AddServiceEndpoint(GetType(IScheduledTasks), New NetTcpBinding(SecurityMode.None), address)
-        Dim failure As Exception = Nothing
-        Dim admin As New Threading.Thread(
+        OnOwnThread(
             Sub()
-                Try
-                    host.Open()
-                    Dim factory As New DuplexChannelFactory(Of IScheduledTasks)(New InstanceContext(Me), New NetTcpBinding(SecurityMode.None), address)
-                    Dim proxy As IScheduledTasks = factory.CreateChannel()
-                    proxy.RegisterCallback()
-                    Assert.True(proxy.IsRegistered())
-                    proxy.GetSQLScheduleAction()
-                    Assert.True(answered.Wait(TimeSpan.FromSeconds(15)))
-                    answered.Reset()
-                    proxy.RunScheduleAction(task, CInt(schedule), "count sites")
-                    proxy.RunScheduleAction(broken, CInt(schedule), "broken")
-                    Dim giveUp As Date = Date.Now.AddSeconds(15)
-                    While results.Count < 2 AndAlso Date.Now < giveUp
-                        Threading.Thread.Sleep(100)
-                    End While
-                    factory.Close()
-                    host.Close()
-                Catch ex As Exception
-                    failure = ex
-                End Try
+                host.Open()
+                Dim factory As New DuplexChannelFactory(Of IScheduledTasks)(New InstanceContext(Me), New NetTcpBinding(SecurityMode.None), address)
+                Dim proxy As IScheduledTasks = factory.CreateChannel()
+                proxy.RegisterCallback()
+                Assert.True(proxy.IsRegistered())
+                proxy.GetSQLScheduleAction()
+                Assert.True(answered.Wait(TimeSpan.FromSeconds(15)))
+                answered.Reset()
+                proxy.RunScheduleAction(task, CInt(schedule), "count sites")
+                proxy.RunScheduleAction(broken, CInt(schedule), "broken")
+                Dim giveUp As Date = Date.Now.AddSeconds(15)
+                While results.Count < 2 AndAlso Date.Now < giveUp
+                    Threading.Thread.Sleep(100)
+                End While
+                factory.Close()
+                host.Close()
             End Sub)
-        admin.Start()
-        admin.Join()
-
-        Assert.Null(failure)
         Dim listed As ScheduleActionInfo = tasks.Single(Function(t) t.ActionSys = task)
         Assert.Equal("later", listed.ScheduleName)
         Assert.Equal(HelperLibrary.ScheduleEngine.ScheduleType.RunOnce, listed.ScheduleType)

@@ -119,24 +119,6 @@ Public Class ChatServiceTests
         Return client.WaitFor(Function(m) m.Message = ChatMessage.ConnectionAccepted)
     End Function
 
-    ''' <summary>
-    ''' Mono's WCF leaves a transaction scope on the thread that opens a host or uses a channel, so
-    ''' that work gets a thread of its own; its failure is thrown here.
-    ''' </summary>
-    Private Shared Sub OnOwnThread(ByVal work As Action)
-        Dim failure As Exception = Nothing
-        Dim worker As New Threading.Thread(Sub()
-                                               Try
-                                                   work()
-                                               Catch ex As Exception
-                                                   failure = ex
-                                               End Try
-                                           End Sub)
-        worker.Start()
-        worker.Join()
-        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
-    End Sub
-
     <Fact>
     Public Sub UsersLogInTalkInTheirOwnFormsHearOfOfflineRecipientsAndCallsAndLogOut()
         Dim org As Object = Scalar("INSERT INTO Organizations (OrganizationName, OrganizationKey) VALUES ('Chat Org', 'k') RETURNING OrganizationSys")
@@ -276,30 +258,21 @@ Public Class ManualSyncTests
         Dim address As String = String.Format("net.tcp://localhost:{0}/EvtaRioServer/", New Random().Next(20000, 30000))
         Dim host As New ServiceModel.ServiceHost(sync, New Uri(address))
         host.AddServiceEndpoint(GetType(IActiveDirecotrySync), New ServiceModel.NetTcpBinding(ServiceModel.SecurityMode.None), "ActiveDirectorySync")
-        Dim failure As Exception = Nothing
-        Dim console As New Threading.Thread(
+        OnOwnThread(
             Sub()
-                Try
-                    host.Open()
-                    Dim factory As New ServiceModel.DuplexChannelFactory(Of IActiveDirecotrySync)(New ServiceModel.InstanceContext(Me),
-                        New ServiceModel.NetTcpBinding(ServiceModel.SecurityMode.None), address & "ActiveDirectorySync")
-                    Dim proxy As IActiveDirecotrySync = factory.CreateChannel()
-                    proxy.RegisterCallback()
-                    Dim template As New DCTemplateHeader With {.OrganizationSys = org, .OrgName = "Manual Org", .LicenseKey = "NOT-A-KEY", .Intranet = 1}
-                    template.Lines.Add(New DCTemplateLine("LDAP://OU=Staff,DC=corp,DC=test", 1))
-                    proxy.InitManualSync(template)
-                    proxy.StartManualSync()
-                    logged.Wait(TimeSpan.FromSeconds(20))
-                    factory.Close()
-                    host.Close()
-                Catch ex As Exception
-                    failure = ex
-                End Try
+                host.Open()
+                Dim factory As New ServiceModel.DuplexChannelFactory(Of IActiveDirecotrySync)(New ServiceModel.InstanceContext(Me),
+                    New ServiceModel.NetTcpBinding(ServiceModel.SecurityMode.None), address & "ActiveDirectorySync")
+                Dim proxy As IActiveDirecotrySync = factory.CreateChannel()
+                proxy.RegisterCallback()
+                Dim template As New DCTemplateHeader With {.OrganizationSys = org, .OrgName = "Manual Org", .LicenseKey = "NOT-A-KEY", .Intranet = 1}
+                template.Lines.Add(New DCTemplateLine("LDAP://OU=Staff,DC=corp,DC=test", 1))
+                proxy.InitManualSync(template)
+                proxy.StartManualSync()
+                logged.Wait(TimeSpan.FromSeconds(20))
+                factory.Close()
+                host.Close()
             End Sub)
-        console.Start()
-        console.Join()
-
-        Assert.Null(failure)
         Assert.True(logged.IsSet)
         Assert.Contains("Synchronization Finished", info)
         Assert.Equal(org, logHeader.DetailsSys)
