@@ -2,6 +2,7 @@
 using System.Data;
 using System.Net.Sockets;
 using System.Text;
+using System.Text.RegularExpressions;
 using Npgsql;
 
 namespace SqlServerStandIn;
@@ -208,24 +209,16 @@ sealed class Session
             parameters.Add((name, r.TypedValue()));
         }
 
-        NpgsqlCommand cmd;
-        string source = proc;
-        if (proc == null)
+        // sp_executesql (id 10) carries the statement and its declarations before the values.
+        string source = proc ?? (string)parameters[0].Value;
+        var values = proc == null ? parameters.Skip(2).ToList() : parameters;
+        var named = values.Select((p, i) => $"\"{p.Name.TrimStart('@').ToLowerInvariant()}\" => ${i + 1}");
+        string text = proc == null
+            ? Translator.Statement(source, values.Select(p => p.Name).ToList())
+            : $"SELECT * FROM {Translator.Name(proc)}({string.Join(", ", named)})";
+        using (var cmd = new NpgsqlCommand(text, Connection()))
         {
-            string statement = (string)parameters[0].Value;
-            var values = parameters.Skip(2).ToList();
-            cmd = new NpgsqlCommand(Translator.Statement(statement, values.Select(p => p.Name).ToList()), Connection());
-            source = statement;
             foreach (var p in values) cmd.Parameters.Add(new NpgsqlParameter { Value = p.Value ?? DBNull.Value });
-        }
-        else
-        {
-            var named = parameters.Select((p, i) => $"\"{p.Name.TrimStart('@').ToLowerInvariant()}\" => ${i + 1}");
-            cmd = new NpgsqlCommand($"SELECT * FROM {Translator.Name(proc)}({string.Join(", ", named)})", Connection());
-            foreach (var p in parameters) cmd.Parameters.Add(new NpgsqlParameter { Value = p.Value ?? DBNull.Value });
-        }
-        using (cmd)
-        {
             var result = Results(cmd, 0xFF, source);
             var w = new TdsWriter();
             w.Bytes(result);
@@ -261,7 +254,7 @@ sealed class Session
             }
             else while (reader.Read()) { }
             long count = hasColumns ? rows : Math.Max(reader.RecordsAffected, 0);
-            w.Bytes(Done(0x0010 | 0x0001, count, doneToken == 0xFF ? (byte)0xFF : doneToken));
+            w.Bytes(Done(0x0010 | 0x0001, count, doneToken));
         } while (reader.NextResult());
         var all = w.ToArray();
         if (doneToken == 0xFD) ClearMoreOnLastDone(all);
@@ -271,8 +264,7 @@ sealed class Session
     static string Spelling(string name, string sql)
     {
         if (name != name.ToLowerInvariant()) return name;
-        var written = System.Text.RegularExpressions.Regex.Match(sql, @"\b" + System.Text.RegularExpressions.Regex.Escape(name) + @"\b",
-                                                                 System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        var written = Regex.Match(sql, @"\b" + Regex.Escape(name) + @"\b", RegexOptions.IgnoreCase);
         return written.Success ? written.Value : name;
     }
 
