@@ -109,8 +109,9 @@ Namespace ScheduleEngine
         ''' <summary>Looks ahead day by day within the duration, up to ten years.</summary>
         Public Overrides Function GetNextRuntime(ByVal after As DateTime) As DateTime?
             Dim day As Date = If(after.Date > DurationStartDate.Date, after.Date, DurationStartDate.Date)
-            Dim lastDay As Date = If(DurationEndDate, after.Date.AddYears(10)).Date
-            While day <= lastDay AndAlso day <= after.Date.AddYears(10)
+            Dim lastDay As Date = after.Date.AddYears(10)
+            If DurationEndDate.HasValue AndAlso DurationEndDate.Value.Date < lastDay Then lastDay = DurationEndDate.Value.Date
+            While day <= lastDay
                 If IsRunDay(day) Then
                     For Each time As DateTime In TimesOfDay(day)
                         If time > after AndAlso time >= DurationStartDate Then Return time

@@ -109,13 +109,14 @@ namespace JulMar.Atapi
         {
             var lines = new List<TapiLine>();
             if (string.IsNullOrEmpty(FileName) || !File.Exists(FileName)) { Lines = lines.ToArray(); return true; }
-            foreach (var fields in ReadFrom(0, out readTo))
+            var entries = ReadFrom(0, out readTo);
+            foreach (var fields in entries)
             {
                 if (fields[0] == "line" && fields.Length >= 4)
                     lines.Add(new TapiLine(fields[1], fields[2], fields[3].Split(',').Select(a => a.Trim())));
             }
             Lines = lines.ToArray();
-            foreach (var fields in ReadFrom(0, out _)) if (fields[0] == "call") Apply(fields, false);
+            foreach (var fields in entries) if (fields[0] == "call") Apply(fields, false);
             watcher = new Timer(_ => Poll(), null, 200, 200);
             return true;
         }
