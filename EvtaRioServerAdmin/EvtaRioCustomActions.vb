@@ -55,8 +55,9 @@ Public Class EvtaRioCustomActions
 
     Public Function OpenDBLogForm() As LogForm Implements ICustomActions.OpenDBLogForm
         Dim log As New LogForm()
-        log.OnLoadForm()
+        ' Shown first: OnLoadForm loads through BeginInvoke, which needs the window's handle.
         log.Show()
+        log.OnLoadForm()
         Return log
     End Function
 

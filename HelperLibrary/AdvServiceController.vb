@@ -41,13 +41,20 @@ Public Class AdvServiceController
     Public ReadOnly Property StatusStr As String
         Get
             Select Case Status
-                Case ServiceControllerStatus.Running : Return "Running"
-                Case ServiceControllerStatus.Stopped : Return "Stopped"
-                Case ServiceControllerStatus.Paused : Return "Paused"
-                Case ServiceControllerStatus.StartPending : Return "Starting"
-                Case ServiceControllerStatus.StopPending : Return "Stopping"
-                Case ServiceControllerStatus.PausePending : Return "Pausing"
-                Case Else : Return "Continuing"
+                Case ServiceControllerStatus.Running
+                    Return "Running"
+                Case ServiceControllerStatus.Stopped
+                    Return "Stopped"
+                Case ServiceControllerStatus.Paused
+                    Return "Paused"
+                Case ServiceControllerStatus.StartPending
+                    Return "Starting"
+                Case ServiceControllerStatus.StopPending
+                    Return "Stopping"
+                Case ServiceControllerStatus.PausePending
+                    Return "Pausing"
+                Case Else
+                    Return "Continuing"
             End Select
         End Get
     End Property

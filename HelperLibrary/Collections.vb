@@ -170,16 +170,21 @@ Public Class Compare2Lists(Of T)
         While i < a.Length OrElse j < b.Length
             Dim order As Integer = If(i >= a.Length, 1, If(j >= b.Length, -1, Comparer(Of T).Default.Compare(a(i), b(j))))
             If order < 0 Then
-                NewListA.Add(a(i)) : i += 1
+                NewListA.Add(a(i))
+                i += 1
             ElseIf order > 0 Then
-                NewListB.Add(b(j)) : j += 1
+                NewListB.Add(b(j))
+                j += 1
             Else
                 If EqualityComparer(Of T).Default.Equals(a(i), b(j)) Then
-                    MatchedListA.Add(a(i)) : MatchedListB.Add(b(j))
+                    MatchedListA.Add(a(i))
+                    MatchedListB.Add(b(j))
                 Else
-                    UnmatchedListA.Add(a(i)) : UnmatchedListB.Add(b(j))
+                    UnmatchedListA.Add(a(i))
+                    UnmatchedListB.Add(b(j))
                 End If
-                i += 1 : j += 1
+                i += 1
+                j += 1
             End If
         End While
     End Sub

@@ -237,6 +237,7 @@ Public Class AdvServiceControllerBox
     Public Event SelectedServiceChanged As EventHandler
 
     Public Property ServiceName As String
+    ''' <summary>The start parameters, separated by spaces, that Start hands the service.</summary>
     Public Property Parameters As String
 
     Public Sub New()
@@ -244,7 +245,7 @@ Public Class AdvServiceControllerBox
         rows.Controls.AddRange(New Control() {cbServices, lblStatus, btnStart, btnStop, btnRestart, cbStartup})
         Controls.Add(rows)
         cbStartup.Items.AddRange(New Object() {ServiceStartupType.Automatic, ServiceStartupType.Manual, ServiceStartupType.Disabled})
-        AddHandler btnStart.Click, Sub() Act(Sub() controller.Start())
+        AddHandler btnStart.Click, Sub() Act(Sub() controller.Start(If(Parameters, String.Empty).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)))
         AddHandler btnStop.Click, Sub() Act(Sub() controller.Stop())
         AddHandler btnRestart.Click, Sub() Act(Sub() controller.Restart())
         AddHandler cbServices.SelectedIndexChanged, AddressOf ServiceSelected

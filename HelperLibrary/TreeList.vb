@@ -96,8 +96,9 @@ Namespace TreeList
         End Sub
 
         Private Sub Changed()
-            Dim owner As TreeListView = If(View, ParentNode?.TreeView)
-            owner?.ContentChanged()
+            Dim owner As TreeListView = View
+            If owner Is Nothing AndAlso ParentNode IsNot Nothing Then owner = ParentNode.TreeView
+            If owner IsNot Nothing Then owner.ContentChanged()
         End Sub
     End Class
 
@@ -140,7 +141,8 @@ Namespace TreeList
                 While root.Parent IsNot Nothing
                     root = root.Parent
                 End While
-                Return root.OwnerCollection?.View
+                If root.OwnerCollection Is Nothing Then Return Nothing
+                Return root.OwnerCollection.View
             End Get
         End Property
 
@@ -150,7 +152,8 @@ Namespace TreeList
 
         Public Sub Expand()
             IsExpanded = True
-            TreeView?.ContentChanged()
+            Dim view As TreeListView = TreeView
+            If view IsNot Nothing Then view.ContentChanged()
         End Sub
 
         ''' <summary>
@@ -162,7 +165,7 @@ Namespace TreeList
             If CheckState = state Then Exit Sub
             CheckState = state
             Dim view As TreeListView = TreeView
-            view?.OnNodeCheckStateChanged(New NodeEventArgs(Me))
+            If view IsNot Nothing Then view.OnNodeCheckStateChanged(New NodeEventArgs(Me))
             If CheckBoxType = CheckBoxTypes.TriState AndAlso state <> CheckState.Indeterminate Then
                 For Each child As Node In Nodes.ToArray()
                     child.ChangeCheckBoxToNext(action, state)
@@ -172,7 +175,7 @@ Namespace TreeList
                 Dim checkedCount As Integer = Parent.Nodes.Where(Function(n) n.Checked).Count()
                 Parent.CheckState = If(checkedCount = 0, CheckState.Unchecked, If(checkedCount = Parent.Nodes.Count, CheckState.Checked, CheckState.Indeterminate))
             End If
-            view?.ContentChanged()
+            If view IsNot Nothing Then view.ContentChanged()
         End Sub
     End Class
 

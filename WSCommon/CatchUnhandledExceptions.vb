@@ -2,7 +2,7 @@ Imports System.ServiceProcess
 Imports DACommon
 
 ''' <summary>
-''' Writes every exception that nothing caught to the service's log file, and marks the service
+''' Names the service's log file and writes every exception that nothing caught to it, and marks the service
 ''' as crashed in its settings when the runtime is terminating.
 ''' </summary>
 Public Class CatchUnhandledExceptions
@@ -10,6 +10,8 @@ Public Class CatchUnhandledExceptions
 
     Public Shared Sub StartCatch(ByVal service As ServiceBase)
         CatchUnhandledExceptions.service = TryCast(service, WindowsServiceCommon)
+        ' The first step of a start: from here on the service writes to its own log file.
+        If CatchUnhandledExceptions.service IsNot Nothing Then DALogReport.FileName = CatchUnhandledExceptions.service.LogFilePath
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf OnUnhandledException
     End Sub
 

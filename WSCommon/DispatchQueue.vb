@@ -102,9 +102,17 @@ Public Class DispatchQueue
         Dim attempts As Integer = 1 + Math.Max(0, Settings.EmailRetryNumberAfterFailure)
         Dim failure As Exception = Nothing
         Dim headerSys As Integer = -1
+        Dim mail As MailMessage = Nothing
+        Try
+            mail = Compose(job)
+        Catch ex As Exception
+            ' An empty, missing or malformed address: the job can't be sent, whatever the retries.
+            failure = ex
+            attempts = 0
+        End Try
         For attempt As Integer = 1 To attempts
             Try
-                Using mail As MailMessage = Compose(job), client As New SmtpClient(Settings.SMTPServer)
+                Using client As New SmtpClient(Settings.SMTPServer)
                     If Not String.IsNullOrEmpty(Settings.SMTPUsername) Then client.Credentials = New NetworkCredential(Settings.SMTPUsername, Settings.SMTPPassword)
                     client.Send(mail)
                 End Using
@@ -114,6 +122,7 @@ Public Class DispatchQueue
                 failure = ex
             End Try
         Next
+        If mail IsNot Nothing Then mail.Dispose()
         If failure Is Nothing Then
             job.Status = AvailableStatusTypes.Completed
             job.StatusMessage = StatusMessages.EmailedSuccessfully

@@ -65,7 +65,7 @@ Public Class ScheduledTasks
                 Return New ScheduleActionInfo With {
                     .ActionSys = task.ActionID, .ActionName = task.ActionName, .Enabled = task.Enabled, .IsBuiltIn = task.IsBuiltIn,
                     .ScheduleSys = task.ScheduleID, .LastRuntimeStamp = task.LastRuntimeStamp, .NextRuntime = Engine.GetNextRuntime(task),
-                    .ScheduleName = schedule?.ScheduleName, .Description = schedule?.Description,
+                    .ScheduleName = If(schedule Is Nothing, Nothing, schedule.ScheduleName), .Description = If(schedule Is Nothing, Nothing, schedule.Description),
                     .ScheduleType = If(TypeOf schedule Is ScheduleOnStartup, ScheduleType.OnStartup, If(TypeOf schedule Is ScheduleRunOnce, ScheduleType.RunOnce, ScheduleType.Recurrent))}
             End Function).ToArray()
     End Function

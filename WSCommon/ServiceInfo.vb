@@ -39,8 +39,8 @@ Public Class ServiceInfo
     End Function
 
     Public Function GetMaintenanceMode() As Boolean Implements IServiceInfo.GetMaintenanceMode
-        Dim ds As DataSet = DACommon.DataAccess.ExecuteCommand("EXEC dbo.GetMaintenanceMode")
-        Return ds IsNot Nothing AndAlso ds.Tables(0).Rows(0).Field(Of Boolean)(0)
+        Dim ds As DataSet = DACommon.DataAccess.ExecuteCommand(GlobalLibrary.Global.DB_GetMaintenanceMode)
+        Return ds IsNot Nothing AndAlso ds.Tables(0).Rows.Count > 0 AndAlso ds.Tables(0).Rows(0).Field(Of Boolean)(0)
     End Function
 
     Public Sub RefreshSchedulesWithActions() Implements IServiceInfo.RefreshSchedulesWithActions

@@ -68,6 +68,17 @@ Public MustInherit Class WindowsServiceCommon
         End Get
     End Property
 
+    ''' <summary>
+    ''' The service's log file beside its exe, named as the tray's Service Log item looks for it: the
+    ''' part of the service name after "-" (DefaultInstance when there is none) and "Service.log".
+    ''' </summary>
+    Public ReadOnly Property LogFilePath As String
+        Get
+            Dim nameParts As String() = ServiceName.Split("-"c)
+            Return IO.Path.Combine(IO.Path.GetDirectoryName([GetType]().Assembly.Location), If(nameParts.Length > 1, nameParts(1), "DefaultInstance") & "Service.log")
+        End Get
+    End Property
+
     ''' <summary>The base address of the service's WCF hosts: net.pipe://localhost/ServiceName.</summary>
     Public ReadOnly Property BaseAddress As String
         Get

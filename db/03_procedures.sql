@@ -218,3 +218,15 @@ BEGIN
     INSERT INTO Anomalies (ErrorMessage, ErrorNumber, ProcedureName, Application, UserSys, SQLString, ComputerName)
         VALUES ($1, $2, $3, $4, $5, $6, $7);
 END $$;
+
+-- The built-in "Backup Database" task: one file <folder>/<database>_<yyyymmdd_hhmiss>.bak with every
+-- row of every table, a line per row (table name, tab, the row as JSON). The database server writes
+-- it, so the folder must be writable by it; load.sh grants the role pg_write_server_files.
+CREATE FUNCTION BackupDatabase(BackupLocation text) RETURNS void LANGUAGE plpgsql AS $$
+DECLARE
+    query text;
+BEGIN
+    SELECT string_agg(format('SELECT %L, row_to_json(t)::text FROM %I t', c.relname, c.relname), ' UNION ALL ' ORDER BY c.relname) INTO query
+        FROM pg_class c JOIN pg_namespace n ON n.oid = c.relnamespace WHERE n.nspname = 'public' AND c.relkind = 'r';
+    EXECUTE format('COPY (%s) TO %L', query, rtrim($1, '/') || '/' || current_database() || '_' || to_char(localtimestamp, 'YYYYMMDD_HH24MISS') || '.bak');
+END $$;

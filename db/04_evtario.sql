@@ -265,10 +265,12 @@ BEGIN
 END $$;
 
 -- Sets a contact's status, with its return date and time and a comment.
-CREATE FUNCTION eb_SetStatus(ContactSys bigint, StatusSys bigint, ReturningDate timestamp, ReturningTime text, Comment text, UpdatedByUserSys bigint)
+-- ReturningDate comes as text: an empty one is 1900-01-01, as SQL Server reads '' for a datetime.
+CREATE FUNCTION eb_SetStatus(ContactSys bigint, StatusSys bigint, ReturningDate text, ReturningTime text, Comment text, UpdatedByUserSys bigint)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-    UPDATE Contacts c SET StatusSys = $2, ReturningDate = $3, ReturningTime = $4, StatusComment = $5, StatusUpdatedByUserSys = $6
+    UPDATE Contacts c SET StatusSys = $2, ReturningDate = CASE WHEN trim($3) = '' THEN timestamp '1900-01-01' ELSE $3::timestamp END,
+        ReturningTime = $4, StatusComment = $5, StatusUpdatedByUserSys = $6
         WHERE c.ContactSys = $1;
 END $$;
 

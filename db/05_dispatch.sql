@@ -78,7 +78,3 @@ BEGIN
         ORDER BY q.DispatchQueueSys;
 END $$;
 
-CREATE FUNCTION GetMaintenanceMode() RETURNS TABLE ("MaintenanceModeEnabled" boolean) LANGUAGE plpgsql AS $$
-BEGIN
-    RETURN QUERY SELECT s.MaintenanceModeEnabled FROM Sites s ORDER BY s.SiteSys LIMIT 1;
-END $$;

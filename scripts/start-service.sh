@@ -17,5 +17,19 @@ if [ ! -d "$MONO_REGISTRY_PATH/LocalMachine" ]; then
 fi
 export MONO_IOMAP=all
 bin=$PWD/004_EvtaRioServerWS/src/bin/Debug
-mono-service -l:"$PWD/run/service.lock" -d:"$bin" -m:EvtaRioServer "$bin/EvtaRioServerWS.exe"
-echo "EvtaRio Server Service started (log: $bin/EvtaRioServerWSSession.log)"
+lock=$PWD/run/service.lock
+alive() { [ -f "$lock" ] && kill -0 "$(cat "$lock")" 2>/dev/null; }
+if alive; then
+  echo "EvtaRio Server Service is already running (process $(cat "$lock"))"
+  exit 0
+elif [ -f "$lock" ]; then
+  echo "Removing the lock of a service that is gone (process $(cat "$lock"))"
+  rm -f "$lock"
+fi
+mono-service -l:"$lock" -d:"$bin" -m:EvtaRioServer "$bin/EvtaRioServerWS.exe"
+for _ in $(seq 20); do alive && break; sleep 0.5; done
+if ! alive; then
+  echo "EvtaRio Server Service did not start (log: $bin/DefaultInstanceService.log)" >&2
+  exit 1
+fi
+echo "EvtaRio Server Service started (log: $bin/DefaultInstanceService.log)"

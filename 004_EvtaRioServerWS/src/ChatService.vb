@@ -920,8 +920,8 @@ Public Class ChatService
             If ServiceData.EBDataAccess.EvtaRioSettings.TAPIEnabled Then
                 tapiObj = New GlobalTAPI.TAPI
                 Dim LineOpened As Integer
-                LineOpened = tapiObj.RegisterTAPI(ServiceData.EBDataAccess.EvtaRioSettings.TAPITSPProviderName)
                 AddHandler tapiObj.AddressStatusChanged, AddressOf tapiObject_AddressStatusChanged
+                LineOpened = tapiObj.RegisterTAPI(ServiceData.EBDataAccess.EvtaRioSettings.TAPITSPProviderName)
                 DALogReport.WriteLine(String.Format("[TAPI Start]: Number Of TAPI Opened Lines is: {0}", LineOpened.ToString), False)
                 TAPIheaderSys = ServiceData.EBDataAccess.InsertLogHeader("TAPI Service", LogHeaderType.TAPIEventLog, LogStatusType.Successfull, CStr("TAPI"), Nothing, 0)
                 ServiceData.EBDataAccess.InsertLogLine(TAPIheaderSys, "TAPI Start", LogLineType.EnterProgram, LogStatusType.Successfull, "TAPI Service Start Listen to " + LineOpened.ToString + " lines", "", 0, "TAPI Service", LogHeaderType.TAPIEventLog, LogStatusType.Successfull, CStr("TAPI"))

@@ -19,9 +19,12 @@ Public Module AdvMessageBoxExt
 
     Private Function ToIcon(ByVal icon As AdvMessageBoxIcon) As MessageBoxIcon
         Select Case icon
-            Case AdvMessageBoxIcon.Information : Return MessageBoxIcon.Information
-            Case AdvMessageBoxIcon.Warning : Return MessageBoxIcon.Warning
-            Case Else : Return MessageBoxIcon.Error
+            Case AdvMessageBoxIcon.Information
+                Return MessageBoxIcon.Information
+            Case AdvMessageBoxIcon.Warning
+                Return MessageBoxIcon.Warning
+            Case Else
+                Return MessageBoxIcon.Error
         End Select
     End Function
 

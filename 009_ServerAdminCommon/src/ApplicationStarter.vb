@@ -27,15 +27,24 @@ Public Class ApplicationStarter
         For Each argument As String In args
             Dim arg As String = argument.Trim().Trim(""""c)
             Select Case arg.ToLowerInvariant()
-                Case "-openmain" : OpenMain = True
-                Case "-opensettings" : OpenSettingsForm = True
-                Case "-openservicecp" : OpenServiceCP = True
-                Case "-dblog" : OpenDBLog = True
-                Case "-servicelog" : OpenServiceLog = True
-                Case "-adminlog" : OpenAdminLog = True
-                Case "-superuser" : SuperUser = True
-                Case "-minimized" : IsMinimized = True
-                Case "-start", "-stop", "-restart" : ServiceAction = arg.Substring(1).ToLowerInvariant()
+                Case "-openmain"
+                    OpenMain = True
+                Case "-opensettings"
+                    OpenSettingsForm = True
+                Case "-openservicecp"
+                    OpenServiceCP = True
+                Case "-dblog"
+                    OpenDBLog = True
+                Case "-servicelog"
+                    OpenServiceLog = True
+                Case "-adminlog"
+                    OpenAdminLog = True
+                Case "-superuser"
+                    SuperUser = True
+                Case "-minimized"
+                    IsMinimized = True
+                Case "-start", "-stop", "-restart"
+                    ServiceAction = arg.Substring(1).ToLowerInvariant()
                 Case Else
                     If arg.StartsWith("-ws", StringComparison.OrdinalIgnoreCase) Then
                         ServiceDisplayName = arg.Substring(3).Trim(""""c)

@@ -107,6 +107,16 @@ Public Class MainForm
             If ApplicationStarter.OpenAdminLog Then
                 ToolStripMenuItemOpenAdminLog_Click(Me, EventArgs.Empty)
             End If
+            ' The start, stop or restart that an elevated relaunch (LaunchMeAsAdmin) was asked for.
+            Select Case ApplicationStarter.ServiceAction
+                Case "start"
+                    StartServiceToolStripMenuItem_Click(Me, EventArgs.Empty)
+                Case "stop"
+                    StopServiceToolStripMenuItem_Click(Me, EventArgs.Empty)
+                Case "restart"
+                    RestartServiceToolStripMenuItem_Click(Me, EventArgs.Empty)
+            End Select
+            ApplicationStarter.ServiceAction = Nothing
 
             Me.Icon = My.Resources.ServerAlt
             AddHandler SettingFormClosed, AddressOf SettingsForm_Closed

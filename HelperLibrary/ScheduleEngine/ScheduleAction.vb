@@ -37,16 +37,30 @@ Namespace ScheduleEngine
         Public Sub InvokeAction() Implements IScheduleAction.InvokeAction
             [Error] = Nothing
             LastRuntimeStamp = Date.Now
-            InternalInvokeAction()
+            Try
+                InternalInvokeAction()
+            Catch ex As Exception
+                [Error] = ex
+            End Try
         End Sub
 
+        ''' <summary>Runs ActionWork on its own thread and waits; an exception of the work is thrown here.</summary>
         Protected Overridable Sub InternalInvokeAction()
             If ActionWork Is Nothing Then Exit Sub
-            Dim worker As New Thread(ActionWork)
+            Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+            Dim worker As New Thread(
+                Sub()
+                    Try
+                        ActionWork.Invoke()
+                    Catch ex As Exception
+                        failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                    End Try
+                End Sub)
             worker.SetApartmentState(ApartmentState)
             worker.IsBackground = True
             worker.Start()
             worker.Join()
+            If failure IsNot Nothing Then failure.Throw()
         End Sub
 
         Public Overrides Function Equals(ByVal obj As Object) As Boolean

@@ -203,10 +203,14 @@ Namespace ScheduleEngine
 
         Private Function IsSelectedDay(ByVal day As Date) As Boolean
             Select Case SelectedDay
-                Case ScheduleDayOfWeekEx.Day : Return True
-                Case ScheduleDayOfWeekEx.WeekDay : Return day.DayOfWeek <> DayOfWeek.Saturday AndAlso day.DayOfWeek <> DayOfWeek.Sunday
-                Case ScheduleDayOfWeekEx.WeekendDay : Return day.DayOfWeek = DayOfWeek.Saturday OrElse day.DayOfWeek = DayOfWeek.Sunday
-                Case Else : Return CInt(day.DayOfWeek) + 1 = CInt(SelectedDay)
+                Case ScheduleDayOfWeekEx.Day
+                    Return True
+                Case ScheduleDayOfWeekEx.WeekDay
+                    Return day.DayOfWeek <> DayOfWeek.Saturday AndAlso day.DayOfWeek <> DayOfWeek.Sunday
+                Case ScheduleDayOfWeekEx.WeekendDay
+                    Return day.DayOfWeek = DayOfWeek.Saturday OrElse day.DayOfWeek = DayOfWeek.Sunday
+                Case Else
+                    Return CInt(day.DayOfWeek) + 1 = CInt(SelectedDay)
             End Select
         End Function
     End Class

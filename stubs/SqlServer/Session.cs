@@ -14,6 +14,7 @@ sealed class Session
     readonly NetworkStream stream;
     readonly NpgsqlDataSource source;
     NpgsqlConnection pg;
+    bool parseOnly;
 
     public Session(TcpClient client, NpgsqlDataSource source)
     {
@@ -144,6 +145,8 @@ sealed class Session
         catch (Exception ex) when (ex is PostgresException || ex is NpgsqlException || ex is NotSupportedException || ex is InvalidCastException || ex is FormatException)
         {
             if (pg != null && pg.State != ConnectionState.Open) { pg.Dispose(); pg = null; }
+            // A batch that failed inside its own BEGIN TRANSACTION leaves no transaction behind.
+            else if (pg != null) try { new NpgsqlCommand("ROLLBACK", pg).ExecuteNonQuery(); } catch (NpgsqlException) { }
             var w = new TdsWriter();
             w.Error(50000, 16, ex.Message);
             w.Bytes(Done(0x0002, 0, (byte)(rpc ? 0xFE : 0xFD)));
@@ -163,11 +166,21 @@ sealed class Session
         return Encoding.Unicode.GetString(body, offset, body.Length - offset);
     }
 
+    /// <summary>
+    /// Runs a batch; SET PARSEONLY ON|OFF switches this session's parse-only mode, in which a batch
+    /// is prepared (parsed and checked) by PostgreSQL but not run.
+    /// </summary>
     byte[] Batch(byte[] body)
     {
         string sql = TextAfterHeaders(body, out _);
+        bool? setting = Translator.ParseOnly(sql);
+        if (setting.HasValue) parseOnly = setting.Value;
+        if (setting.HasValue) return Done(0, 0, 0xFD);
         using var cmd = new NpgsqlCommand(Translator.Batch(sql), Connection());
-        return Results(cmd, 0xFD, sql);
+        if (!parseOnly) return Results(cmd, 0xFD, sql);
+        cmd.Prepare();
+        cmd.Unprepare();
+        return Done(0, 0, 0xFD);
     }
 
     /// <summary>

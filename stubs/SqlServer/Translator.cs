@@ -1,6 +1,8 @@
 // The T-SQL the project sends, rewritten for PostgreSQL: EXEC of a procedure becomes a call of the
 // PostgreSQL function of that name (named arguments with =>), N'..' literals lose the N, the dbo.
-// schema goes, and the @names of an sp_executesql statement become $1, $2, ...
+// schema goes, and the @names of an sp_executesql statement become $1, $2, ... A batch's leading
+// DECLARE @v type SET @v = literal pairs put the literal in place of @v, BEGIN, COMMIT and ROLLBACK
+// TRAN[SACTION] become transaction statements of their own, and SELECT TOP n ... becomes ... LIMIT n.
 using System.Text;
 using System.Text.RegularExpressions;
 
@@ -10,13 +12,31 @@ static class Translator
 {
     static readonly Regex Exec = new(@"^\s*EXEC(UTE)?\s+(?<name>[\[\]\w\.]+)\s*(?<args>.*?)\s*;?\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
     static readonly Regex NamedArg = new(@"^@(?<name>\w+)\s*=\s*(?<value>.*)$", RegexOptions.Singleline);
+    static readonly Regex Variable = new(@"^\s*DECLARE\s+(?<name>@\w+)\s+\w+(\s*\(\s*\w+\s*\))?\s+SET\s+\k<name>\s*=\s*(?<value>N?'(?:[^']|'')*'|[-+\w\.]+)\s*;?", RegexOptions.IgnoreCase);
+    static readonly Regex Transaction = new(@"\G(?<verb>BEGIN|COMMIT|ROLLBACK)\s+TRAN(SACTION)?\b", RegexOptions.IgnoreCase);
+    static readonly Regex Top = new(@"^\s*SELECT\s+TOP\s*\(?\s*(?<count>\d+)\s*\)?\s+(?<rest>.*?)[\s;]*$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
+    static readonly Regex ParseOnlySetting = new(@"^\s*SET\s+PARSEONLY\s+(?<value>ON|OFF)[\s;]*$", RegexOptions.IgnoreCase);
+
+    /// <summary>ON or OFF for a batch that is SET PARSEONLY ON|OFF, else null.</summary>
+    public static bool? ParseOnly(string sql)
+    {
+        var setting = ParseOnlySetting.Match(sql);
+        return setting.Success ? string.Equals(setting.Groups["value"].Value, "ON", StringComparison.OrdinalIgnoreCase) : null;
+    }
 
     public static string Name(string name) => Regex.Replace(name.Replace("[", "").Replace("]", ""), @"^dbo\.", "", RegexOptions.IgnoreCase);
 
     public static string Batch(string sql)
     {
+        for (var variable = Variable.Match(sql); variable.Success; variable = Variable.Match(sql))
+            sql = Regex.Replace(sql[variable.Length..], Regex.Escape(variable.Groups["name"].Value) + @"\b", variable.Groups["value"].Value.Replace("$", "$$"), RegexOptions.IgnoreCase);
         var exec = Exec.Match(sql);
-        if (!exec.Success) return Rewrite(sql, null);
+        if (!exec.Success)
+        {
+            string statements = Regex.Replace(Rewrite(sql, null), @"^[\s;]+|(?<=;)[\s;]+", " ").Trim();
+            var top = Top.Match(statements);
+            return top.Success && !statements.Contains(';') ? $"SELECT {top.Groups["rest"].Value} LIMIT {top.Groups["count"].Value}" : statements;
+        }
         var args = SplitArguments(exec.Groups["args"].Value).Select(arg =>
         {
             var named = NamedArg.Match(arg);
@@ -77,6 +97,11 @@ static class Translator
                 i = end;
             }
             else if ((c == 'd' || c == 'D') && string.Compare(sql, i, "dbo.", 0, 4, StringComparison.OrdinalIgnoreCase) == 0 && (i == 0 || !char.IsLetterOrDigit(sql[i - 1]))) i += 4;
+            else if ((i == 0 || !char.IsLetterOrDigit(sql[i - 1])) && Transaction.Match(sql, i) is { Success: true } transaction)
+            {
+                result.Append(';').Append(transaction.Groups["verb"].Value.ToUpperInvariant()).Append(';');
+                i += transaction.Length;
+            }
             else { result.Append(c); i++; }
         }
         return result.ToString();

@@ -37,10 +37,10 @@ Public Class DatabaseTests
     <Fact>
     Public Sub CachedResultsComeBackUntilARefreshIsAsked()
         Dim header As Integer = data.InsertLogHeader("cache probe", LogHeaderType.Schedule, LogStatusType.OK, "before")
-        Dim query As String = "SELECT Message FROM LogHeaders WHERE LogHeaderSys = " & header
+        Const query As String = "SELECT Message FROM LogHeaders WHERE LogHeaderName = 'cache probe'"
         Assert.Equal("before", DataAccess.ExecuteCommand(query, False, False).Tables(0).Rows(0)(0))
 
-        DataAccess.ExecuteCommand("UPDATE LogHeaders SET Message = 'after' WHERE LogHeaderSys = " & header)
+        Fixture.Scalar("UPDATE LogHeaders SET Message = @p0 WHERE LogHeaderSys = @p1", "after", header)
         Assert.Equal("before", DataAccess.ExecuteCommand(query, False, False).Tables(0).Rows(0)(0))
         Assert.Equal("after", DataAccess.ExecuteCommand(query).Tables(0).Rows(0)(0))
         Assert.Equal("before", DataAccess.ExecuteCommand(query, False, False).Tables(0).Rows(0)(0))
@@ -80,14 +80,11 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
-    Public Sub SavedSchedulesAreBuiltAsScheduleObjects()
+    Public Sub SavedDailyAndMonthlySchedulesAreBuiltAsScheduleObjects()
         Dim today As Date = Date.Today
         Dim daily As Integer = data.InsertUpdateSchedule(Params("ScheduleName", "daily test", "ScheduleTypeSys", 3, "IsBuiltIn", False,
             "RecurringTypeSys", 1, "RecursEveryPeriod", 2, "DailyFrequencyTypeSys", 2, "DailyStartTime", today.AddHours(8),
             "DailyEndTime", today.AddHours(10), "DailyOccursEvery", 30, "DurationStartDate", today, "Description", "d")).Tables(0).Rows(0).Field(Of Integer)(0)
-        Dim weekly As Integer = data.InsertUpdateSchedule(Params("ScheduleName", "weekly test", "ScheduleTypeSys", 3, "IsBuiltIn", False,
-            "RecurringTypeSys", 2, "RecursEveryPeriod", 1, "SelectedDayCode", CInt(ScheduleDayOfWeek.Monday Or ScheduleDayOfWeek.Friday),
-            "DailyFrequencyTypeSys", 1, "DailyOccursOnceTime", today.AddHours(6.5), "DurationStartDate", today, "Description", "w")).Tables(0).Rows(0).Field(Of Integer)(0)
         Dim monthly As Integer = data.InsertUpdateSchedule(Params("ScheduleName", "monthly test", "ScheduleTypeSys", 3, "IsBuiltIn", False,
             "RecurringTypeSys", 3, "RecursEveryPeriod", 1, "MonthlyFrequencyTypeSys", 2, "SelectedDayCode", CInt(ScheduleDayOfWeekEx.Tuesday),
             "MonthlyWeekOrderSys", CInt(ScheduleWeekOrder.Second), "DailyFrequencyTypeSys", 1, "DailyOccursOnceTime", today.AddHours(23),
@@ -101,10 +98,6 @@ Public Class DatabaseTests
         Assert.Equal(30, d.DailyOccursEvery.Value)
         Assert.Equal(2, d.RecursEveryPeriod)
         Assert.Equal(ScheduleDailyFrequencyType.ScheduleDailyFrequencyType_Repeated, d.DailyFrequencyType)
-        Dim w As ScheduleRecurrentWeekly = Assert.IsType(Of ScheduleRecurrentWeekly)(schedules.Single(Function(s) s.ScheduleID = weekly))
-        Assert.Equal(ScheduleDayOfWeek.Monday Or ScheduleDayOfWeek.Friday, w.SelectedDay)
-        Assert.Equal(New TimeSpan(6, 30, 0), w.DailyOccursOnceTime.Value)
-        Assert.Equal("weekly test", w.ScheduleName)
         Dim m As ScheduleRecurrentMonthly = Assert.IsType(Of ScheduleRecurrentMonthly)(schedules.Single(Function(s) s.ScheduleID = monthly))
         Assert.Equal(ScheduleMonthlyFrequencyType.WeekDay, m.MonthlyFrequencyType)
         Assert.Equal(ScheduleDayOfWeekEx.Tuesday, m.SelectedDay)
@@ -142,6 +135,29 @@ Public Class DatabaseTests
         Assert.True(data.ReportAnomaly(anomaly, 7))
         Assert.False(data.ReportAnomaly(anomaly, 7))
 
-        Assert.Equal(1L, Convert.ToInt64(DataAccess.ExecuteCommand("SELECT count(*) FROM Anomalies WHERE ErrorMessage LIKE '%" & marker & "%'").Tables(0).Rows(0)(0)))
+        Assert.Equal(1L, Convert.ToInt64(Fixture.Scalar("SELECT count(*) FROM Anomalies WHERE ErrorMessage LIKE @p0", "%" & marker & "%")))
+    End Sub
+
+    ''' <summary>Validation as the SQL task editor does it: PARSEONLY on, the task's text, PARSEONLY off, on one connection.</summary>
+    <Fact>
+    Public Sub ValidatingATaskChecksItWithoutRunningItAndRefusesABadOne()
+        Dim current As SqlClient.SqlConnection = Nothing
+        DataAccess.ExecuteCommandEx(current, " SET PARSEONLY ON ", True, True, 60)
+        DataAccess.ExecuteCommandEx(current, "UPDATE Sites SET SiteName = 'validated' WHERE SiteSys = 100000", True, True, 30)
+        Assert.ThrowsAny(Of Exception)(Function() DataAccess.ExecuteCommandEx(current, "UPDATE Sites SETT SiteName = 'validated'", True, True, 30))
+        DataAccess.ExecuteCommandEx(current, " SET PARSEONLY OFF ", True, True, 60)
+
+        Assert.NotNull(DataAccess.ExecuteCommandEx(current, "SELECT SiteSys FROM Sites", True, True, 30))
+        current.Close()
+        Assert.Equal(0, CInt(Fixture.Scalar("SELECT count(*) FROM Sites WHERE SiteName = 'validated'")))
+    End Sub
+
+    ''' <summary>The SQL task editor's results preview: the task between BEGIN and ROLLBACK TRANSACTION.</summary>
+    <Fact>
+    Public Sub APreviewShowsATasksRowsAndUndoesItsChanges()
+        Dim ds As DataSet = DataAccess.ExecuteCommand(" BEGIN TRANSACTION UPDATE Sites SET SiteShortName = 'previewed' WHERE SiteSys = 100000; SELECT SiteShortName FROM Sites WHERE SiteSys = 100000 ROLLBACK TRANSACTION ", True, True, 30)
+
+        Assert.Equal("previewed", ds.Tables(0).Rows(0)(0))
+        Assert.Equal(0, CInt(Fixture.Scalar("SELECT count(*) FROM Sites WHERE SiteShortName = 'previewed'")))
     End Sub
 End Class

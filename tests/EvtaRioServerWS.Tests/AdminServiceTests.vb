@@ -73,52 +73,21 @@ Public Class AdminServiceTests
         Return sink
     End Function
 
-    Private Function QueueEmail(ByVal subject As String) As Integer
-        service.DataAccess.InsertUpdateDispatchQueueEmail(Nothing, 1, "ann@example.test", "service@example.test", Subject:=subject, Message:="The report is ready.")
-        Return CInt(DataAccess.ExecuteCommand(String.Format("SELECT DispatchQueueSys FROM DispatchQueue WHERE Subject = '{0}'", subject)).Tables(0).Rows(0)(0))
+    Private Function QueueEmail(ByVal subject As String, ByVal toAddress As String) As Integer
+        service.DataAccess.InsertUpdateDispatchQueueEmail(Nothing, 1, toAddress, "service@example.test", Subject:=subject, Message:="The report is ready.")
+        Return CInt(Fixture.Scalar("SELECT DispatchQueueSys FROM DispatchQueue WHERE Subject = @p0", subject))
     End Function
 
-    Private Function CheckQueueAction() As IScheduleAction
-        service.ScheduledTasks.Refresh()
-        Return service.ScheduledTasks.Engine.GetActions().OfType(Of DispatchQueueScheduleAction)().Single()
+    Private Shared Function JobStatus(ByVal sys As Integer) As Integer
+        Return CInt(Fixture.Scalar("SELECT Status FROM DispatchQueue WHERE DispatchQueueSys = @p0", sys))
     End Function
 
-    Private Shared Function Job(ByVal sys As Integer) As DataRow
-        Return DataAccess.ExecuteCommand("SELECT Status, StatusMessage, NumberOfRetries FROM DispatchQueue WHERE DispatchQueueSys = " & sys).Tables(0).Rows(0)
+    Private Shared Function JobMessage(ByVal sys As Integer) As String
+        Return CStr(Fixture.Scalar("SELECT StatusMessage FROM DispatchQueue WHERE DispatchQueueSys = @p0", sys))
     End Function
 
-    <Fact>
-    Public Sub TheCheckQueueActionSendsAQueuedEmailAndMarksItCompleted()
-        Dim subject As String = "Report " & Guid.NewGuid().ToString("N")
-        Dim sys As Integer = QueueEmail(subject)
-        Dim received As New Text.StringBuilder
-        Dim sink As Threading.Thread = SmtpSink(received)
-
-        service.ScheduledTasks.Engine.RunAction(CheckQueueAction())
-
-        Assert.True(sink.Join(TimeSpan.FromSeconds(20)))
-        Assert.Contains("Subject: " & subject, received.ToString())
-        Assert.Contains("The report is ready.", received.ToString())
-        Assert.Equal(CInt(AvailableStatusTypes.Completed), Job(sys)("Status"))
-        Assert.Equal(StatusMessages.EmailedSuccessfully, Job(sys)("StatusMessage"))
-    End Sub
-
-    <Fact>
-    Public Sub AnEmailThatCannotBeSentIsTriedAgainThenMarkedErrored()
-        Dim sys As Integer = QueueEmail("Unsendable " & Guid.NewGuid().ToString("N"))
-
-        service.DispatchQueue.CheckQueue()
-
-        Assert.Equal(CInt(AvailableStatusTypes.Error), Job(sys)("Status"))
-        Assert.Equal(2, Job(sys)("NumberOfRetries"))
-        Assert.StartsWith(StatusMessages.EmailingFailed, CStr(Job(sys)("StatusMessage")))
-    End Sub
-
-    <Fact>
-    Public Sub TheScheduledTasksServiceRunsATaskAndListsItsNextRun()
-        Dim schedule As Object = DataAccess.ExecuteCommand(String.Format("INSERT INTO Schedules (ScheduleName, ScheduleTypeSys, RunOnceLaunchDateTime, Description) VALUES ('later', 2, '{0:yyyy-MM-dd HH:mm:ss}', 'Occurs later.') RETURNING ScheduleSys", Date.Now.AddDays(3))).Tables(0).Rows(0)(0)
-        Dim task As Integer = CInt(DataAccess.ExecuteCommand(String.Format("INSERT INTO ScheduleActions (ScheduleActionName, ScheduleActionTypeSys, Command, ScheduleSys) VALUES ('count sites', 3, 'SELECT count(*) FROM Sites', {0}) RETURNING ScheduleActionSys", schedule)).Tables(0).Rows(0)(0))
-        Dim broken As Integer = CInt(DataAccess.ExecuteCommand(String.Format("INSERT INTO ScheduleActions (ScheduleActionName, ScheduleActionTypeSys, Command, ScheduleSys) VALUES ('broken', 3, 'SELECT * FROM NoSuchTable', {0}) RETURNING ScheduleActionSys", schedule)).Tables(0).Rows(0)(0))
+    ''' <summary>Hosts the service's ScheduledTasks on a TCP port and hands a registered client of it to the work.</summary>
+    Private Sub WithScheduledTasksClient(ByVal work As Action(Of IScheduledTasks))
         service.ScheduledTasks.Refresh()
         Dim address As String = String.Format("net.tcp://localhost:{0}/EvtaRioServer/ScheduledTasks", New Random().Next(30000, 40000))
         Dim host As New ServiceHost(service.ScheduledTasks)
@@ -129,25 +98,77 @@ Public Class AdminServiceTests
                 Dim factory As New DuplexChannelFactory(Of IScheduledTasks)(New InstanceContext(Me), New NetTcpBinding(SecurityMode.None), address)
                 Dim proxy As IScheduledTasks = factory.CreateChannel()
                 proxy.RegisterCallback()
-                Assert.True(proxy.IsRegistered())
-                proxy.GetSQLScheduleAction()
-                Assert.True(answered.Wait(TimeSpan.FromSeconds(15)))
-                answered.Reset()
-                proxy.RunScheduleAction(task, CInt(schedule), "count sites")
-                proxy.RunScheduleAction(broken, CInt(schedule), "broken")
-                Dim giveUp As Date = Date.Now.AddSeconds(15)
-                While results.Count < 2 AndAlso Date.Now < giveUp
-                    Threading.Thread.Sleep(100)
-                End While
+                work(proxy)
                 factory.Close()
                 host.Close()
             End Sub)
+    End Sub
+
+    Private Shared Function NewTask(ByVal name As String, ByVal command As String, ByVal scheduleSys As Object) As Integer
+        Return CInt(Fixture.Scalar("INSERT INTO ScheduleActions (ScheduleActionName, ScheduleActionTypeSys, Command, ScheduleSys) VALUES (@p0, 3, @p1, @p2) RETURNING ScheduleActionSys", name, command, scheduleSys))
+    End Function
+
+    <Fact>
+    Public Sub TheCheckQueueActionSendsAQueuedEmailAndMarksAnUnaddressableOneErrored()
+        Dim subject As String = "Report " & Guid.NewGuid().ToString("N")
+        Dim sent As Integer = QueueEmail(subject, "ann@example.test")
+        Dim unaddressable As Integer = QueueEmail("Nobody " & Guid.NewGuid().ToString("N"), "")
+        Dim received As New Text.StringBuilder
+        Dim sink As Threading.Thread = SmtpSink(received)
+        service.ScheduledTasks.Refresh()
+        Dim check As IScheduleAction = service.ScheduledTasks.Engine.GetActions().OfType(Of DispatchQueueScheduleAction)().Single()
+
+        service.ScheduledTasks.Engine.RunAction(check)
+
+        Assert.True(sink.Join(TimeSpan.FromSeconds(20)))
+        Assert.Contains("Subject: " & subject, received.ToString())
+        Assert.Contains("The report is ready.", received.ToString())
+        Assert.Equal(CInt(AvailableStatusTypes.Completed), JobStatus(sent))
+        Assert.Equal(StatusMessages.EmailedSuccessfully, JobMessage(sent))
+        Assert.Equal(CInt(AvailableStatusTypes.Error), JobStatus(unaddressable))
+        Assert.StartsWith(StatusMessages.EmailingFailed, JobMessage(unaddressable))
+        Assert.Null(check.Error)
+    End Sub
+
+    <Fact>
+    Public Sub AnEmailThatCannotBeSentIsTriedAgainThenMarkedErrored()
+        Dim sys As Integer = QueueEmail("Unsendable " & Guid.NewGuid().ToString("N"), "ann@example.test")
+
+        service.DispatchQueue.CheckQueue()
+
+        Assert.Equal(CInt(AvailableStatusTypes.Error), JobStatus(sys))
+        Assert.Equal(2, CInt(Fixture.Scalar("SELECT NumberOfRetries FROM DispatchQueue WHERE DispatchQueueSys = @p0", sys)))
+        Assert.StartsWith(StatusMessages.EmailingFailed, JobMessage(sys))
+    End Sub
+
+    <Fact>
+    Public Sub TheAdminsTaskListShowsEachTasksScheduleAndNextRun()
+        Dim schedule As Object = Fixture.Scalar("INSERT INTO Schedules (ScheduleName, ScheduleTypeSys, RunOnceLaunchDateTime, Description) VALUES ('later', 2, @p0, 'Occurs later.') RETURNING ScheduleSys", Date.Now.AddDays(3))
+        Dim task As Integer = NewTask("count sites", "SELECT count(*) FROM Sites", schedule)
+
+        WithScheduledTasksClient(
+            Sub(proxy)
+                proxy.GetSQLScheduleAction()
+                Assert.True(answered.Wait(TimeSpan.FromSeconds(15)))
+            End Sub)
+
         Dim listed As ScheduleActionInfo = tasks.Single(Function(t) t.ActionSys = task)
         Assert.Equal("later", listed.ScheduleName)
         Assert.Equal(HelperLibrary.ScheduleEngine.ScheduleType.RunOnce, listed.ScheduleType)
         Assert.True(listed.NextRuntime.Value > Date.Now.AddDays(2))
-        Assert.Contains(String.Format("{0}|False|The task 'count sites' ran successfully.", task), results)
-        Assert.Contains(results, Function(r) r.StartsWith(broken & "|True|"))
+    End Sub
+
+    <Fact>
+    Public Sub ATaskRunAtTheAdminsRequestAnswersWithItsFailure()
+        Dim broken As Integer = NewTask("broken", "SELECT * FROM NoSuchTable", 1)
+
+        WithScheduledTasksClient(
+            Sub(proxy)
+                proxy.RunScheduleAction(broken, 1, "broken")
+                Assert.True(answered.Wait(TimeSpan.FromSeconds(15)))
+            End Sub)
+
+        Assert.Contains(results, Function(r) r.StartsWith(broken & "|True|") AndAlso r.Contains("nosuchtable"))
     End Sub
 
     <Fact>
@@ -157,18 +178,26 @@ Public Class AdminServiceTests
         Dim chat As New ChatService(service)
         chat.Start()
         Try
-            Dim stopped As Func(Of Integer) = Function() CInt(DataAccess.ExecuteCommand("SELECT count(*) FROM LogLines WHERE LogLineName = 'Chat Service is stopped'").Tables(0).Rows(0)(0))
+            Dim stopped As Func(Of Integer) = Function() CInt(Fixture.Scalar("SELECT count(*) FROM LogLines WHERE LogLineName = 'Chat Service is stopped'"))
             Dim before As Integer = stopped()
 
             service.ServiceInfo.InvokeServiceEvent(ServiceEventType.RestartChat)
 
             Assert.Equal(before + 1, stopped())
             Assert.True(chat.IsRunning)
-            Using client As New TcpClient("127.0.0.1", service.EBDataAccess.EvtaRioSettings.ChatTCPPort)
-                Assert.True(client.Connected)
-            End Using
+            ' The connection is the check: TcpClient throws when nothing listens on the port.
+            Dim client As New TcpClient("127.0.0.1", service.EBDataAccess.EvtaRioSettings.ChatTCPPort)
+            client.Close()
         Finally
             chat.Stop()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheMaintenanceModeIsTheSitesFlag()
+        Fixture.Scalar("UPDATE Sites SET MaintenanceModeEnabled = @p0", True)
+        Assert.True(service.ServiceInfo.GetMaintenanceMode())
+        Fixture.Scalar("UPDATE Sites SET MaintenanceModeEnabled = @p0", False)
+        Assert.False(service.ServiceInfo.GetMaintenanceMode())
     End Sub
 End Class

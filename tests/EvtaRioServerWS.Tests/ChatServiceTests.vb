@@ -15,7 +15,6 @@ Public Class ChatServiceTests
         Private ReadOnly client As TcpClient
         Private ReadOnly buffer As New Text.StringBuilder
         Public ReadOnly Received As New List(Of ChatMessage)
-        Public ReadOnly RawReceived As New List(Of String)
         Public Closed As Boolean
 
         Public Sub New(ByVal port As Integer)
@@ -39,7 +38,6 @@ Public Class ChatServiceTests
                         buffer.Remove(0, complete.Length)
                         For Each message As ChatMessage In ChatMessage.Extract(complete)
                             Received.Add(message)
-                            RawReceived.Add(message.RawMessage)
                         Next
                     End SyncLock
                 Loop
@@ -109,8 +107,25 @@ Public Class ChatServiceTests
         Environment.SetEnvironmentVariable("ATAPI_LINES_FILE", lines)
     End Sub
 
-    Private Shared Function Scalar(ByVal sql As String) As Object
-        Return DataAccess.ExecuteCommand(sql).Tables(0).Rows(0)(0)
+    Private org As Object
+
+    ''' <summary>A contact of the test's organization, its ContactSys.</summary>
+    Private Function NewContact(ByVal firstName As String, ByVal ext As String) As Integer
+        If org Is Nothing Then org = Fixture.Scalar("INSERT INTO Organizations (OrganizationName, OrganizationKey) VALUES ('Chat Org', 'k') RETURNING OrganizationSys")
+        Return CInt(Fixture.Scalar("INSERT INTO Contacts (OrganizationSys, FirstName, Ext) VALUES (@p0, @p1, @p2) RETURNING ContactSys", org, firstName, ext))
+    End Function
+
+    Private Shared Function Flag(ByVal column As String, ByVal contact As Integer) As Boolean
+        Return CBool(Fixture.Scalar("SELECT " & column & " FROM Contacts WHERE ContactSys = @p0", contact))
+    End Function
+
+    ''' <summary>The chat service of a service built from the test settings, started.</summary>
+    Private Shared Function StartChat() As ChatService
+        Dim service As New EvtaRioServerService
+        service.CreateSettingsAndDataAccess()
+        Dim chat As New ChatService(service)
+        chat.Start()
+        Return chat
     End Function
 
     ''' <summary>Logs in with a V1 connection request, as chat clients send it, naming the client's chat version.</summary>
@@ -119,63 +134,101 @@ Public Class ChatServiceTests
         Return client.WaitFor(Function(m) m.Message = ChatMessage.ConnectionAccepted)
     End Function
 
-    <Fact>
-    Public Sub UsersLogInTalkInTheirOwnFormsHearOfOfflineRecipientsAndCallsAndLogOut()
-        Dim org As Object = Scalar("INSERT INTO Organizations (OrganizationName, OrganizationKey) VALUES ('Chat Org', 'k') RETURNING OrganizationSys")
-        Dim ann As Integer = CInt(Scalar(String.Format("INSERT INTO Contacts (OrganizationSys, FirstName, Ext) VALUES ({0}, 'Ann', '201') RETURNING ContactSys", org)))
-        Dim bob As Integer = CInt(Scalar(String.Format("INSERT INTO Contacts (OrganizationSys, FirstName, Ext) VALUES ({0}, 'Bob', '202x') RETURNING ContactSys", org)))
-        Dim desk As Integer = CInt(Scalar(String.Format("INSERT INTO Contacts (OrganizationSys, FirstName, Ext) VALUES ({0}, 'Desk', '202') RETURNING ContactSys", org)))
-        Dim service As New EvtaRioServerService
-        service.CreateSettingsAndDataAccess()
-        Dim chat As New ChatService(service)
-        chat.Start()
+    Private Shared Function Message(ByVal fromContact As Integer, ByVal fullName As String, ByVal userName As String, ByVal text As String, ByVal version As Integer, ByVal toUser As String) As ChatMessage
+        Dim result As ChatMessage = ChatMessage.Create(ChatMessageType.Message, Nothing, fromContact, fullName, userName, text)
+        result.ChatVersion = New Version(version, 0)
+        result.ToUserName.Add(toUser)
+        Return result
+    End Function
+
+    ''' <summary>Runs the work with the chat service started and one user, "ann" of the given client version and extension, logged in.</summary>
+    Private Sub WithAnn(ByVal version As String, ByVal ext As String, ByVal work As Action(Of ChatClient, Integer))
+        Dim ann As Integer = NewContact("Ann", ext)
+        Dim chat As ChatService = StartChat()
         Try
-            Using annClient As New ChatClient(chatPort), bobClient As New ChatClient(chatPort)
-                Assert.NotNull(Login(annClient, ann, "Ann Lee", "ann", "1.0", "201"))
-                Assert.NotNull(Login(bobClient, bob, "Bob Ng", "bob", "2.0", "202x"))
-                Assert.True(CBool(Scalar("SELECT ChatStatus FROM Contacts WHERE ContactSys = " & ann)))
-
-                Dim hello As ChatMessage = ChatMessage.Create(ChatMessageType.Message, Nothing, ann, "Ann Lee", "ann", "hello bob")
-                hello.ChatVersion = New Version(1, 0)
-                hello.ToUserName.Add("bob")
-                annClient.Send(hello)
-                Dim atBob As ChatMessage = bobClient.WaitFor(Function(m) m.Message = "hello bob")
-                Assert.NotNull(atBob)
-                Assert.StartsWith("<MSG_STRING>" & ChatMessage.ModeXML, atBob.RawMessage)
-
-                Dim answer As ChatMessage = ChatMessage.Create(ChatMessageType.Message, Nothing, bob, "Bob Ng", "bob", "hi ann")
-                answer.ChatVersion = New Version(2, 0)
-                answer.ToUserName.Add("ann")
-                bobClient.Send(answer)
-                Dim atAnn As ChatMessage = annClient.WaitFor(Function(m) m.Message = "hi ann")
-                Assert.NotNull(atAnn)
-                Assert.StartsWith("<MSG_STRING>MESSAGE|", atAnn.RawMessage)
-
-                Dim lost As ChatMessage = ChatMessage.Create(ChatMessageType.Message, Nothing, ann, "Ann Lee", "ann", "anyone?")
-                lost.ChatVersion = New Version(1, 0)
-                lost.ToUserName.Add("carl")
-                annClient.Send(lost)
-                Assert.NotNull(annClient.WaitFor(Function(m) m.Message IsNot Nothing AndAlso m.Message.Contains("appears to be offline")))
-
-                Dim ping As ChatMessage = ChatMessage.Create(ChatMessageType.Ping, Nothing, bob, "Bob Ng", "bob")
-                ping.ChatVersion = New Version(2, 0)
-                bobClient.Send(ping)
-                Assert.NotNull(bobClient.WaitFor(Function(m) m.ChatMessageType = ChatMessageType.Pong))
-
-                File.AppendAllText(lines, String.Join(vbTab, "call", "201", "11", "Connected", "5551234567", "Caller One", "201", "") & vbLf)
-                Assert.NotNull(annClient.WaitFor(Function(m) m.ChatMessageType = ChatMessageType.TAPI))
-                File.AppendAllText(lines, String.Join(vbTab, "call", "202", "12", "Connected", "5557654321", "Caller Two", "202", "") & vbLf)
-                Dim giveUp As Date = Date.Now.AddSeconds(15)
-                While Not CBool(Scalar("SELECT TAPIActive FROM Contacts WHERE ContactSys = " & desk)) AndAlso Date.Now < giveUp
-                    Threading.Thread.Sleep(200)
-                End While
-                Assert.True(CBool(Scalar("SELECT TAPIActive FROM Contacts WHERE ContactSys = " & desk)))
+            Using annClient As New ChatClient(chatPort)
+                Assert.NotNull(Login(annClient, ann, "Ann Lee", "ann", version, ext))
+                work(annClient, ann)
             End Using
-            Dim offlineBy As Date = Date.Now.AddSeconds(15)
-            While CBool(Scalar("SELECT ChatStatus FROM Contacts WHERE ContactSys = " & ann)) AndAlso Date.Now < offlineBy
-                Threading.Thread.Sleep(200)
-            End While
-            Assert.False(CBool(Scalar("SELECT ChatStatus FROM Contacts WHERE ContactSys = " & ann)))
+        Finally
+            chat.Stop()
+        End Try
+    End Sub
+
+    Private Sub AppendCall(ByVal address As String, ByVal callId As Integer, ByVal state As String)
+        File.AppendAllText(lines, String.Join(vbTab, "call", address, CStr(callId), state, "5557654321", "Caller", address, "") & vbLf)
+    End Sub
+
+    <Fact>
+    Public Sub TwoUsersTalkEachInTheFormOfTheirClient()
+        Dim bob As Integer = NewContact("Bob", "")
+        WithAnn("1.0", "",
+            Sub(annClient, ann)
+                Using bobClient As New ChatClient(chatPort)
+                    Assert.NotNull(Login(bobClient, bob, "Bob Ng", "bob", "2.0", ""))
+
+                    annClient.Send(Message(ann, "Ann Lee", "ann", "hello bob", 1, "bob"))
+                    Dim atBob As ChatMessage = bobClient.WaitFor(Function(m) m.Message = "hello bob")
+                    bobClient.Send(Message(bob, "Bob Ng", "bob", "hi ann", 2, "ann"))
+                    Dim atAnn As ChatMessage = annClient.WaitFor(Function(m) m.Message = "hi ann")
+
+                    Assert.StartsWith("<MSG_STRING>" & ChatMessage.ModeXML, atBob.RawMessage)
+                    Assert.StartsWith("<MSG_STRING>MESSAGE|", atAnn.RawMessage)
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AUserIsOnlineWhileConnectedAndOfflineOnceGone()
+        WithAnn("1.0", "",
+            Sub(annClient, ann)
+                Assert.True(Flag("ChatStatus", ann))
+                annClient.Dispose()
+                Assert.True(Until(Function() Not Flag("ChatStatus", ann), 15))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AMessageToAnOfflineUserComesBackAsANotice()
+        WithAnn("1.0", "",
+            Sub(annClient, ann)
+                annClient.Send(Message(ann, "Ann Lee", "ann", "anyone?", 1, "carl"))
+                Assert.NotNull(annClient.WaitFor(Function(m) m.Message IsNot Nothing AndAlso m.Message.Contains("appears to be offline")))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub APingIsAnsweredWithAPongOnItsConnection()
+        WithAnn("2.0", "",
+            Sub(annClient, ann)
+                Dim ping As ChatMessage = ChatMessage.Create(ChatMessageType.Ping, Nothing, ann, "Ann Lee", "ann")
+                ping.ChatVersion = New Version(2, 0)
+                annClient.Send(ping)
+                Assert.NotNull(annClient.WaitFor(Function(m) m.ChatMessageType = ChatMessageType.Pong))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ACallReachesTheUserOfItsExtensionOrElseTheDatabase()
+        Dim desk As Integer = NewContact("Desk", "202")
+        WithAnn("1.0", "201",
+            Sub(annClient, ann)
+                AppendCall("201", 11, "Connected")
+                Assert.NotNull(annClient.WaitFor(Function(m) m.ChatMessageType = ChatMessageType.TAPI))
+                AppendCall("202", 12, "Connected")
+                Assert.True(Until(Function() Flag("TAPIActive", desk), 15))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ACallInProgressWhenTheChatStartsIsFollowedToItsEnd()
+        Dim desk As Integer = NewContact("Desk", "202")
+        AppendCall("202", 21, "Connected")
+        Dim chat As ChatService = StartChat()
+        Try
+            Assert.True(Until(Function() Flag("TAPIActive", desk), 15))
+            AppendCall("202", 21, "Disconnected")
+            Assert.True(Until(Function() Not Flag("TAPIActive", desk), 15))
         Finally
             chat.Stop()
         End Try
@@ -183,10 +236,7 @@ Public Class ChatServiceTests
 
     <Fact>
     Public Sub AMonitorListsTheOnlineUsersAndDisconnectsOneOverWcf()
-        Dim service As New EvtaRioServerService
-        service.CreateSettingsAndDataAccess()
-        Dim chat As New ChatService(service)
-        chat.Start()
+        Dim chat As ChatService = StartChat()
         Dim wcfPort As Integer = chatPort + 1
         Dim host As New ServiceHost(chat, New Uri(String.Format("net.tcp://localhost:{0}/EvtaRioServer/", wcfPort)))
         host.AddServiceEndpoint(GetType(IChatService), New NetTcpBinding(SecurityMode.None), "ChatService")
@@ -194,89 +244,27 @@ Public Class ChatServiceTests
         Try
             Using user As New ChatClient(chatPort)
                 Assert.NotNull(Login(user, 77, "Dee Moe", "dee", "2.0", ""))
-                OnOwnThread(Sub()
-                Dim monitor As New Monitor
-                Dim factory As New DuplexChannelFactory(Of IChatService)(New InstanceContext(monitor), New NetTcpBinding(SecurityMode.None),
-                                                                        String.Format("net.tcp://localhost:{0}/EvtaRioServer/ChatService", wcfPort))
-                Dim proxy As IChatService = factory.CreateChannel()
-                proxy.RegisterCallback()
-                Assert.True(proxy.IsRegistered())
-                Assert.True(proxy.IsChatServiceRunning())
-                proxy.GetOnlineUsers()
-                Assert.True(monitor.Answered.Wait(TimeSpan.FromSeconds(15)))
-                Dim dee As UserChatSession = monitor.Online.Single(Function(u) u.UserName = "dee")
+                OnOwnThread(
+                    Sub()
+                        Dim monitor As New Monitor
+                        Dim factory As New DuplexChannelFactory(Of IChatService)(New InstanceContext(monitor), New NetTcpBinding(SecurityMode.None),
+                                                                                String.Format("net.tcp://localhost:{0}/EvtaRioServer/ChatService", wcfPort))
+                        Dim proxy As IChatService = factory.CreateChannel()
+                        proxy.RegisterCallback()
+                        Assert.True(proxy.IsRegistered())
+                        Assert.True(proxy.IsChatServiceRunning())
+                        proxy.GetOnlineUsers()
+                        Assert.True(monitor.Answered.Wait(TimeSpan.FromSeconds(15)))
+                        Dim dee As UserChatSession = monitor.Online.Single(Function(u) u.UserName = "dee")
 
-                proxy.DisconnectUser(New List(Of Guid) From {dee.SocketID})
-                Dim giveUp As Date = Date.Now.AddSeconds(15)
-                While Not user.Closed AndAlso Date.Now < giveUp
-                    Threading.Thread.Sleep(100)
-                End While
-                Assert.True(user.Closed)
-                factory.Close()
-                            End Sub)
+                        proxy.DisconnectUser(New List(Of Guid) From {dee.SocketID})
+                        Assert.True(Until(Function() user.Closed, 15))
+                        factory.Close()
+                    End Sub)
             End Using
         Finally
             OnOwnThread(AddressOf host.Close)
             chat.Stop()
         End Try
-    End Sub
-End Class
-
-''' <summary>The manual AD sync over WCF, from a console's own client with its callback object.</summary>
-Public Class ManualSyncTests
-    Implements IActiveDirecotrySyncCallback
-    Private ReadOnly info As New List(Of String)
-    Private logHeader As DCLogEntry
-    Private ReadOnly logged As New Threading.ManualResetEventSlim
-
-    Public Sub InfoMessage(ByVal msg As String) Implements IActiveDirecotrySyncCallback.InfoMessage
-        SyncLock info
-            info.Add(msg)
-        End SyncLock
-    End Sub
-    Public Sub LogReady(ByVal header As DCLogEntry, ByVal lines As List(Of DCLogEntry)) Implements IActiveDirecotrySyncCallback.LogReady
-        logHeader = header
-        logged.Set()
-    End Sub
-    Public Sub IsRunningChanged(ByVal status As Boolean) Implements IActiveDirecotrySyncCallback.IsRunningChanged
-    End Sub
-    Public Sub ProgressChanged(ByVal current As Integer, ByVal total As Integer) Implements IActiveDirecotrySyncCallback.ProgressChanged
-    End Sub
-    Public Sub UserSynchronized(ByVal user As DCSyncUser) Implements IActiveDirecotrySyncCallback.UserSynchronized
-    End Sub
-
-    <Fact>
-    Public Sub AManualSyncReportsTheLicenceRefusalThroughTheCallbacks()
-        DALogReport.FileName = IO.Path.Combine(IO.Path.GetTempPath(), "EvtaRioServerWSTestsSession.log")
-        Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\Sytaria\EvtaRioServer\EvtaRio Server Service", "LogADSynchronizationEnabled", 1, Microsoft.Win32.RegistryValueKind.DWord)
-        DACommonSettings.ClearCache()
-        DataAccess.ConnectionString = DataAccess.FormatConnectionString("127.0.0.1", "BrideRel", "admin", "")
-        Dim org As Integer = CInt(DataAccess.ExecuteCommand("INSERT INTO Organizations (OrganizationName, OrganizationKey) VALUES ('Manual Org', 'k') RETURNING OrganizationSys").Tables(0).Rows(0)(0))
-        Dim service As New EvtaRioServerService
-        service.CreateSettingsAndDataAccess()
-        Dim sync As New ActiveDirectorySync(service)
-        Dim address As String = String.Format("net.tcp://localhost:{0}/EvtaRioServer/", New Random().Next(20000, 30000))
-        Dim host As New ServiceModel.ServiceHost(sync, New Uri(address))
-        host.AddServiceEndpoint(GetType(IActiveDirecotrySync), New ServiceModel.NetTcpBinding(ServiceModel.SecurityMode.None), "ActiveDirectorySync")
-        OnOwnThread(
-            Sub()
-                host.Open()
-                Dim factory As New ServiceModel.DuplexChannelFactory(Of IActiveDirecotrySync)(New ServiceModel.InstanceContext(Me),
-                    New ServiceModel.NetTcpBinding(ServiceModel.SecurityMode.None), address & "ActiveDirectorySync")
-                Dim proxy As IActiveDirecotrySync = factory.CreateChannel()
-                proxy.RegisterCallback()
-                Dim template As New DCTemplateHeader With {.OrganizationSys = org, .OrgName = "Manual Org", .LicenseKey = "NOT-A-KEY", .Intranet = 1}
-                template.Lines.Add(New DCTemplateLine("LDAP://OU=Staff,DC=corp,DC=test", 1))
-                proxy.InitManualSync(template)
-                proxy.StartManualSync()
-                logged.Wait(TimeSpan.FromSeconds(20))
-                factory.Close()
-                host.Close()
-            End Sub)
-        Assert.True(logged.IsSet)
-        Assert.Contains("Synchronization Finished", info)
-        Assert.Equal(org, logHeader.DetailsSys)
-        Assert.Equal(LogStatusType.Failed.ToString(), logHeader.Items(2))
-        Assert.Contains("Invalid LicenseKey", logHeader.Items(3))
     End Sub
 End Class

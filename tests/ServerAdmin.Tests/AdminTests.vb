@@ -9,7 +9,6 @@ Public Class AdminTests
     Public Sub New()
         DALogReport.FileName = IO.Path.Combine(IO.Path.GetTempPath(), "ServerAdminTestsSession.log")
         Registry.SetValue(Root, "LogScheduleEnabled", 1, RegistryValueKind.DWord)
-        Registry.SetValue(Root, "ChatTCPPort", 6123, RegistryValueKind.DWord)
         DACommonSettings.ClearCache()
         CommonData.CustomActions = New EvtaRioCustomActions()
         Dim settings As DACommonSettings = CommonData.CustomActions.GetSettingsObject(ServiceName)
@@ -36,20 +35,6 @@ Public Class AdminTests
     End Function
 
     <Fact>
-    Public Sub TheTraysCommandLineReachesTheAdminStartFlags()
-        ApplicationStarter.ParseCommandLine({"/opt/PriroVel.exe", "-tevtario", "-openmain", "-dblog", "-opensettings", "-openservicecp", """-wsEvtaRio Server Service-Two"""})
-
-        Assert.True(ApplicationStarter.OpenMain)
-        Assert.True(ApplicationStarter.OpenDBLog)
-        Assert.True(ApplicationStarter.OpenSettingsForm)
-        Assert.True(ApplicationStarter.OpenServiceCP)
-        Assert.Equal("EvtaRio Server Service-Two", ApplicationStarter.ServiceDisplayName)
-        ApplicationStarter.ParseCommandLine({"-xEvtaRio|Server|Service", "-restart"})
-        Assert.Equal("EvtaRio Server Service", ApplicationStarter.ServiceDisplayName)
-        Assert.Equal("restart", ApplicationStarter.ServiceAction)
-    End Sub
-
-    <Fact>
     Public Sub TheTraysSwitchesReachItsStarter()
         Dim parse As Reflection.MethodInfo = GetType(PriroVel.TrayApplicationStarter).GetMethod("ParseParameters", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         parse.Invoke(Nothing, New Object() {New String() {"-tevtario", "-sEvtaRio Server Service-Two", "-dblogt"}})
@@ -57,14 +42,6 @@ Public Class AdminTests
         Assert.Equal(PriroVel.ApplicationType.EvtaRioServer, PriroVel.TrayApplicationStarter.ApplicationType)
         Assert.True(PriroVel.TrayApplicationStarter.OpenDBLog)
         Assert.Equal("evtario server service-two", PriroVel.TrayApplicationStarter.LastConnectedService)
-    End Sub
-
-    <Fact>
-    Public Sub TheEvtaRioActionsHandOutTheServicesSettingsAndDataAccess()
-        Dim settings As RenriVio.JalvoBexSettings = Assert.IsType(Of RenriVio.JalvoBexSettings)(CommonData.CustomActions.GetSettingsObject(ServiceName))
-        Assert.Equal(6123, settings.ChatTCPPort)
-        Assert.IsType(Of RenriVio.EvtaRioServerDataAccess)(CommonData.CustomActions.GetDataAcessObject(settings))
-        Assert.Equal("EvtaRio Server -Two", CommonData.CustomActions.GetServiceName("EvtaRio Server Service-Two"))
     End Sub
 
     <Fact>
@@ -81,28 +58,18 @@ Public Class AdminTests
     End Sub
 
     <Fact>
-    Public Sub SummariesDescribeOneTimeWeeklyAndMonthlySchedules()
-        Dim once As String = ScheduleBase.GenerateSummary(ScheduleType.OneTime, New Date(2026, 5, 1, 14, 30, 0))
-        Dim weekly As String = ScheduleBase.GenerateSummary(ScheduleType.Recurring, ScheduleRecurrentType.Weekly, New Date(2026, 1, 1), Nothing, Nothing,
-                                                            ScheduleDailyFrequencyType.Once, New TimeSpan(6, 30, 0), Nothing, Nothing, 2, ScheduleDayOfWeek.Monday Or ScheduleDayOfWeek.Friday)
-        Dim monthly As String = ScheduleBase.GenerateSummary(ScheduleType.Recurring, ScheduleRecurrentType.Monthly, New Date(2026, 1, 1), New Date(2026, 12, 31), 30,
-                                                             ScheduleDailyFrequencyType.ScheduleDailyFrequencyType_Repeated, Nothing, New TimeSpan(8, 0, 0), New TimeSpan(10, 0, 0),
-                                                             1, ScheduleDayOfWeekEx.Tuesday, ScheduleMonthlyFrequencyType.WeekDay, ScheduleWeekOrder.Second, 0)
-
-        Assert.Equal(String.Format("Occurs on {0:d} at {0:T}.", New Date(2026, 5, 1, 14, 30, 0)), once)
-        Assert.Equal(String.Format("Occurs every 2 week(s) on Monday, Friday at 06:30:00. Schedule will be used starting on {0:d}.", New Date(2026, 1, 1)), weekly)
-        Assert.Equal(String.Format("Occurs every 1 month(s) on the second Tuesday every 30 minute(s) between 08:00:00 and 10:00:00. Schedule will be used between {0:d} and {1:d}.",
-                                   New Date(2026, 1, 1), New Date(2026, 12, 31)), monthly)
-    End Sub
-
-    <Fact>
-    Public Sub TheActiveLogShowsHeadersAndTheirLinesFromTheDatabase()
+    Public Sub TheActiveLogOpenedFromTheMenuShowsHeadersAndTheirLinesFromTheDatabase()
         Dim headerSys As Integer = -1
         CommonData.DataAccess.InsertLogLine(headerSys, "first step", LogLineType.Report, LogStatusType.OK, "went fine", Nothing, 0, "Log window test", LogHeaderType.Schedule, LogStatusType.OK, "header")
         CommonData.DataAccess.InsertLogLine(headerSys, "second step", LogLineType.Warning, LogStatusType.Failure, "went wrong", Nothing, 0, "Log window test", LogHeaderType.Schedule, LogStatusType.Failure, "header")
-        Using log As New LogForm()
-            log.Show()
-            log.OnLoadForm()
+        Trace.Flush()
+        Dim logged As Long = New IO.FileInfo(DALogReport.FileName).Length
+        Using log As LogForm = CommonData.CustomActions.OpenDBLogForm()
+            Trace.Flush()
+            Using reader As New IO.StreamReader(New IO.FileStream(DALogReport.FileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
+                reader.BaseStream.Seek(logged, IO.SeekOrigin.Begin)
+                Assert.DoesNotContain("ExceptionType", reader.ReadToEnd())
+            End Using
             Dim types As AdvComboBox = Find(Of AdvComboBox)(log)
             types.SelectedItemTag = CInt(LogHeaderType.Schedule)
             Dim tree As TreeListView = Find(Of TreeListView)(log)

@@ -8,13 +8,15 @@ Public Class ServiceTests
     Public Sub New()
         Directory.CreateDirectory("/tmp/evtario-test-pictures")
         org = Scalar("INSERT INTO Organizations (OrganizationName, OrganizationKey) VALUES ('Web Org', 'right-key') RETURNING OrganizationSys")
-        status = Scalar(String.Format("INSERT INTO Statuses (OrganizationSys, Status) VALUES ({0}, 'Out to lunch') RETURNING StatusSys", org))
-        Dim contact As Long = Scalar(String.Format("INSERT INTO Contacts (OrganizationSys, FirstName, LastName) VALUES ({0}, 'Ann', 'Lee') RETURNING ContactSys", org))
-        user = Scalar(String.Format("INSERT INTO Users (ContactSys, UserName) VALUES ({0}, 'ann') RETURNING UserSys", contact))
+        status = Scalar("INSERT INTO Statuses (OrganizationSys, Status) VALUES (@p0, 'Out to lunch') RETURNING StatusSys", org)
+        Dim contact As Long = Scalar("INSERT INTO Contacts (OrganizationSys, FirstName, LastName) VALUES (@p0, 'Ann', 'Lee') RETURNING ContactSys", org)
+        user = Scalar("INSERT INTO Users (ContactSys, UserName) VALUES (@p0, 'ann') RETURNING UserSys", contact)
     End Sub
 
-    Private Function Scalar(ByVal sql As String) As Long
-        Return Convert.ToInt64(web.WebServiceSQLLoadData(sql).Tables(0).Rows(0)(0))
+    ''' <summary>Fixture SQL with its values as parameters @p0, @p1, ..., through the web service's own call.</summary>
+    Private Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Long
+        Dim parameters As SqlClient.SqlParameter() = values.Select(Function(v, i) New SqlClient.SqlParameter("@p" & i, v)).ToArray()
+        Return Convert.ToInt64(web.WebServiceSQLLoadData(sql, parameters).Tables(0).Rows(0)(0))
     End Function
 
     ''' <summary>A 320 x 480 greyscale image of stripes; seed changes their spacing and phase.</summary>
@@ -42,17 +44,20 @@ Public Class ServiceTests
         Assert.Equal("ann", web.GetUsers(org, "right-key").Tables(0).Rows(0)("UserName"))
         Assert.Equal("Out to lunch", web.GetStatuses(org, "right-key").Tables(0).Rows(0)("Status"))
         Assert.Single(web.GetStatusesArrayTable(org, "right-key"))
+
+        Assert.True(web.UpdateUserStatus(org, "right-key", user, user, status, "", "", "working from home"))
+        Assert.Equal(New Date(1900, 1, 1), web.GetUserStatus(org, "right-key", user).Tables(0).Rows(0)("ReturningDate"))
     End Sub
 
     <Fact>
     Public Sub EncryptedSqlComesBackAsEncryptedDataSetXml()
         Dim cipher As New TripleDES
-        Dim answer As Byte() = web.SQLLoadData(cipher.Encrypt("SELECT OrganizationName FROM Organizations WHERE OrganizationSys = " & org))
+        Dim answer As Byte() = web.SQLLoadData(cipher.Encrypt("SELECT OrganizationName FROM Organizations ORDER BY OrganizationSys DESC LIMIT 1"))
 
         Dim ds As New DataSet
         ds.ReadXml(New StringReader(cipher.Decrypt(answer)))
         Assert.Equal("Web Org", ds.Tables(0).Rows(0)("organizationname"))
-        Assert.True(web.SQLRunCommand(cipher.Encrypt("UPDATE Organizations SET OrganizationName = 'Renamed' WHERE OrganizationSys = " & org)))
+        Assert.True(web.SQLRunCommand(cipher.Encrypt("UPDATE Organizations SET OrganizationName = 'Renamed' WHERE OrganizationName = 'Web Org'")))
         Assert.False(web.SQLRunCommand(cipher.Encrypt("UPDATE NoSuchTable SET x = 1")))
     End Sub
 
