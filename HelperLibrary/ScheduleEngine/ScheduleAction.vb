@@ -18,7 +18,8 @@ Namespace ScheduleEngine
     ''' <summary>
     ''' An action whose work is the ActionWork delegate. InvokeAction records the run time and runs
     ''' the work through InternalInvokeAction, on a thread of the action's ApartmentState; the
-    ''' caller waits for it. Actions are ordered and compared by ActionID and ScheduleID.
+    ''' caller waits for it, and an exception of the work ends in Error. Actions are ordered and
+    ''' compared by ActionID and ScheduleID.
     ''' </summary>
     Public MustInherit Class ScheduleAction
         Implements IScheduleAction, IComparable

@@ -60,7 +60,7 @@ Public Class DatabaseTests
 
         Assert.True(firstLine > 0)
         Assert.Equal(firstHeader, headerSys)
-        Dim header As DataRow = data.GetLogHeader(Params("LogHeaderTypeSys", CInt(LogHeaderType.Schedule))).Tables(0).Select("LogHeaderSys = " & headerSys)(0)
+        Dim header As DataRow = data.GetLogHeader(Params("LogHeaderTypeSys", CInt(LogHeaderType.Schedule))).Tables(0).AsEnumerable().Single(Function(r) r.Field(Of Integer)("LogHeaderSys") = headerSys)
         Assert.Equal("Nightly", header("LogHeaderName"))
         Assert.Equal("header text", header("Message"))
         Assert.Equal(CInt(LogStatusType.Failure), header("LogStatusTypeSys"))
