@@ -123,13 +123,11 @@ Namespace ScheduleEngine
             ThreadPool.QueueUserWorkItem(Sub() RunAction(action))
         End Sub
 
-        ''' <summary>Runs the action now, on this thread, and reports the run; a failure ends in the action's Error.</summary>
+        ''' <summary>Runs the action now, on this thread, and reports the run.</summary>
         Public Sub RunAction(ByVal action As IScheduleAction)
             Dim started As DateTime = Date.Now
             Try
                 action.InvokeAction()
-            Catch ex As Exception
-                action.Error = ex
             Finally
                 SyncLock sync
                     running.Remove(action)

@@ -146,7 +146,7 @@ sealed class Session
         {
             if (pg != null && pg.State != ConnectionState.Open) { pg.Dispose(); pg = null; }
             // A batch that failed inside its own BEGIN TRANSACTION leaves no transaction behind.
-            else if (pg != null) try { new NpgsqlCommand("ROLLBACK", pg).ExecuteNonQuery(); } catch (NpgsqlException) { }
+            else if (pg != null) try { using var rollback = new NpgsqlCommand("ROLLBACK", pg); rollback.ExecuteNonQuery(); } catch (NpgsqlException) { }
             var w = new TdsWriter();
             w.Error(50000, 16, ex.Message);
             w.Bytes(Done(0x0002, 0, (byte)(rpc ? 0xFE : 0xFD)));
@@ -174,8 +174,11 @@ sealed class Session
     {
         string sql = TextAfterHeaders(body, out _);
         bool? setting = Translator.ParseOnly(sql);
-        if (setting.HasValue) parseOnly = setting.Value;
-        if (setting.HasValue) return Done(0, 0, 0xFD);
+        if (setting.HasValue)
+        {
+            parseOnly = setting.Value;
+            return Done(0, 0, 0xFD);
+        }
         using var cmd = new NpgsqlCommand(Translator.Batch(sql), Connection());
         if (!parseOnly) return Results(cmd, 0xFD, sql);
         cmd.Prepare();
