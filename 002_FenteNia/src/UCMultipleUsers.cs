@@ -144,7 +144,7 @@ namespace FenteNia
                         // Changed fires only when the selection list really changes, not for every
                         // copy of the user kept in step below.
                         SelectedUsers.BinaryAdd(currentUserSys);
-                        Changed(this, EventArgs.Empty);
+                        if (Changed != null) Changed(this, EventArgs.Empty);
                     }
                 }
                 else
@@ -152,7 +152,7 @@ namespace FenteNia
                     if (nIndex >= 0)
                     {
                         SelectedUsers.RemoveAt(nIndex);
-                        Changed(this, EventArgs.Empty);
+                        if (Changed != null) Changed(this, EventArgs.Empty);
                     }
                 }
 
@@ -453,7 +453,7 @@ namespace FenteNia
                 string[] values = value.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
                 foreach (string nextUser in values)
                 {
-                    SelectedUsers.Add(Convert.ToInt32(nextUser));
+                    SelectedUsers.BinaryAdd(Convert.ToInt32(nextUser));
                 }
 
             }

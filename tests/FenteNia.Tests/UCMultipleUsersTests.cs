@@ -42,5 +42,10 @@ public class UCMultipleUsersTests
         Assert.Equal("17;", control.SelectedUsersString);
         Assert.Equal(1, changes);
         Assert.True(tree.Nodes.Single(n => n.Id == 0).Nodes.Single(n => n.Id == 17).Checked);
+
+        // A selection given out of order is still searched right: checking Bo again adds no copy.
+        control.SelectedUsersString = "17;5;";
+        tree.Nodes.Single(n => n.Id == 0).Nodes.Single(n => n.Id == 5).ChangeCheckBoxToNext(TreeListViewAction.UserClicked, CheckState.Checked);
+        Assert.Equal("5;17;", control.SelectedUsersString);
     }
 }
