@@ -13,7 +13,7 @@ namespace GlobalTAPI
         ActiveAddressesStatus Addresses = new ActiveAddressesStatus();
         bool InitializedSuccessfully;
         ArrayList ProviderNames;
-        string ActiveProviderNames;
+        System.Collections.Generic.Dictionary<string, string> AddressProviders = new System.Collections.Generic.Dictionary<string, string>();
         System.Timers.Timer restartTAPITimer;
 
         /// <summary>Initializes TAPI lines.</summary>
@@ -105,9 +105,6 @@ namespace GlobalTAPI
         /// <param name="ProviderName">Provider&#39;s name</param>
         public int RegisterTAPI(string ProviderName, string Extension)
         {
-            // Recorded before the initialization check so a later restart re-registers against
-            // this provider even if this call fails. Only the last provider name passed is kept.
-            ActiveProviderNames = ProviderName;
             if (!InitializedSuccessfully)
                 return -1;
             int NumberOfRegisteredLines = 0;
@@ -141,6 +138,7 @@ namespace GlobalTAPI
                                 // that method indexes the status dictionary by address and would
                                 // throw for an unknown key.
                                 Addresses.AddAddress(_mgr.Lines[i].Addresses[j].Address);
+                                AddressProviders[_mgr.Lines[i].Addresses[j].Address] = ProviderName;
                                 AdjustAddressStatus(_mgr.Lines[i].Addresses[j]);
                                 ++NumberOfRegisteredLines;
                                 // Stops at the first line and address that match, so the result is
@@ -165,7 +163,6 @@ namespace GlobalTAPI
         /// <param name="ProviderName">Provider&#39;s name</param>
         public int RegisterTAPI(string ProviderName)
         {
-            ActiveProviderNames = ProviderName;
             if (!InitializedSuccessfully)
                 return -1;
             int NumberOfRegisteredLines = 0;
@@ -200,6 +197,7 @@ namespace GlobalTAPI
                             // subscription.
                             _mgr.Lines[i].Addresses[j].CallStateChanged += new System.EventHandler<JulMar.Atapi.CallStateEventArgs>(OnCallStateChanged);
                             Addresses.AddAddress(_mgr.Lines[i].Addresses[j].Address);
+                            AddressProviders[_mgr.Lines[i].Addresses[j].Address] = ProviderName;
                             //check if the current address state has already been sent to the client, if not, send it then!
                             AdjustAddressStatus(_mgr.Lines[i].Addresses[j]);
                             ++NumberOfRegisteredLines;
@@ -304,22 +302,23 @@ namespace GlobalTAPI
             return formatedString;
         }
         /// <summary>
-        /// Shutdown disposes the restart timer, yet this method is called from that timer's Elapsed
-        /// event. The old manager is shut down but not disposed before being replaced.
+        /// This method is called from the restart timer's Elapsed event, so it shuts down only the
+        /// manager and keeps the timer. The old manager is shut down but not disposed before being replaced.
         /// </summary>
         bool RestartTAPI()
         {
-            Shutdown();
+            if (InitializedSuccessfully)
+                _mgr.Shutdown();
             _mgr = new JulMar.Atapi.TapiManager("GlobalTAPI");
             InitializedSuccessfully = _mgr.Initialize();
             if (InitializedSuccessfully)
             {
                 JulMar.Atapi.TapiAddress RegisteredAddress;
                 // Keys come from earlier registrations, and every address is re-registered under
-                // the single provider name stored last.
+                // the provider it was registered with.
                 foreach (string SingleAddress in Addresses.AddressesStatus.Keys)
                 {
-                    ReregisterTAPI(ActiveProviderNames, SingleAddress, out RegisteredAddress);
+                    ReregisterTAPI(AddressProviders[SingleAddress], SingleAddress, out RegisteredAddress);
                     // Null means the extension was not found again or could not be opened; its
                     // stored status is then left as it was.
                     if (RegisteredAddress != null)
