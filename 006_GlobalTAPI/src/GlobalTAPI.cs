@@ -460,6 +460,7 @@ namespace GlobalTAPI
                                 }
 
                                 _mgr.Lines[i].Addresses[j].CallStateChanged += new System.EventHandler<JulMar.Atapi.CallStateEventArgs>(OnCallStateChanged);
+                                RegisterdAddress = _mgr.Lines[i].Addresses[j];
                                 ++NumberOfRegisteredLines;
                                 return NumberOfRegisteredLines;
                             }
