@@ -42,4 +42,28 @@ public class TapiTests
         Assert.False(events[1].IsActive);
         Assert.Equal(7, events[1].CallId);
     }
+
+    [Fact]
+    public void ExtensionsOfEveryProviderStayMonitoredAcrossRepeatedRestarts()
+    {
+        string file = Path.GetTempFileName();
+        File.WriteAllText(file, "line\tTest TSP\tLine 1\t201,202\nline\tOther TSP\tLine 9\t900\n");
+        Environment.SetEnvironmentVariable("ATAPI_LINES_FILE", file);
+        int events = 0;
+        var tapi = new TAPI(1);
+        tapi.AddressStatusChanged += (s, e) => Interlocked.Increment(ref events);
+        try
+        {
+            Assert.Equal(1, tapi.RegisterTAPI("Test TSP", "202"));
+            Assert.Equal(1, tapi.RegisterTAPI("Other TSP", "900"));
+            File.AppendAllText(file, "call\t202\t7\tConnected\t5551234567\tAnn Lee\t202\t\n");
+            // The call's start, then an end and a new start for the ongoing call at each restart.
+            Assert.True(SpinWait.SpinUntil(() => Volatile.Read(ref events) >= 5, TimeSpan.FromSeconds(10)));
+        }
+        finally
+        {
+            tapi.Dispose();
+            Environment.SetEnvironmentVariable("ATAPI_LINES_FILE", null);
+        }
+    }
 }
