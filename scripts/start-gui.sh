@@ -8,7 +8,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 bash scripts/setup.sh
 bash scripts/standin.sh --keep
-bin=$PWD/008_PriroVel/src/bin/Debug
+bin=$PWD/PriroVel/bin/Debug
 [ -f "$bin/EvtaRioServerAdmin.exe" ] && [ -f "$bin/PriroVel.exe" ] || dotnet build EvtaRioServer.slnx -nologo -v q -clp:ErrorsOnly
 export MONO_REGISTRY_PATH=${MONO_REGISTRY_PATH:-$PWD/run/registry}
 if [ ! -d "$MONO_REGISTRY_PATH/LocalMachine" ]; then

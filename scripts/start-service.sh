@@ -7,7 +7,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 bash scripts/setup.sh
 bash scripts/standin.sh --keep
-[ -f 004_EvtaRioServerWS/src/bin/Debug/EvtaRioServerWS.exe ] || dotnet build EvtaRioServer.slnx -nologo -v q -clp:ErrorsOnly
+[ -f EvtaRioServerWS/bin/Debug/EvtaRioServerWS.exe ] || dotnet build EvtaRioServer.slnx -nologo -v q -clp:ErrorsOnly
 mkdir -p run/calendars
 export MONO_REGISTRY_PATH=${MONO_REGISTRY_PATH:-$PWD/run/registry}
 if [ ! -d "$MONO_REGISTRY_PATH/LocalMachine" ]; then
@@ -16,7 +16,7 @@ if [ ! -d "$MONO_REGISTRY_PATH/LocalMachine" ]; then
   sed -i "s|</values>|<value name=\"EXServer\"\ntype=\"string\">file://$PWD/run/calendars</value>\n</values>|" "$key"
 fi
 export MONO_IOMAP=all
-bin=$PWD/004_EvtaRioServerWS/src/bin/Debug
+bin=$PWD/EvtaRioServerWS/bin/Debug
 lock=$PWD/run/service.lock
 alive() { [ -f "$lock" ] && kill -0 "$(cat "$lock")" 2>/dev/null; }
 if alive; then

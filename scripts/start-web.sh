@@ -8,9 +8,9 @@ bash scripts/setup.sh
 command -v fastcgi-mono-server4 >/dev/null && command -v nginx >/dev/null || {
   apt-get update -qq; DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-fastcgi-server4 nginx-light >/dev/null; }
 bash scripts/standin.sh --keep
-[ -f 007_part/src/bin/App.dll ] || dotnet build 007_part/src/App.vbproj -nologo -v q -clp:ErrorsOnly
+[ -f EvtaRioWebService/bin/App.dll ] || dotnet build EvtaRioWebService/App.vbproj -nologo -v q -clp:ErrorsOnly
 mkdir -p run /tmp/evtario-pictures
-site=$PWD/007_part/src
+site=$PWD/EvtaRioWebService
 port=${WEB_PORT:-8088}
 MONO_IOMAP=all setsid fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:9123 >run/fastcgi.log 2>&1 < /dev/null &
 echo $! > run/fastcgi.pid

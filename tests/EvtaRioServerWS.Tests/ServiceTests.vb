@@ -43,7 +43,7 @@ Public Class ServiceTests
     Public Sub TheServiceStartsUnderMonoServiceIntoItsOwnLogAndStops()
         Dim before As Object = Fixture.Scalar("SELECT coalesce(max(LogLineSys), 0) FROM LogLines")
         Dim bin As String = Path.GetDirectoryName(GetType(EvtaRioServerService).Assembly.Location)
-        bin = Path.GetFullPath(Path.Combine(bin, "..", "..", "..", "..", "004_EvtaRioServerWS", "src", "bin", "Debug"))
+        bin = Path.GetFullPath(Path.Combine(bin, "..", "..", "..", "..", "EvtaRioServerWS", "bin", "Debug"))
         Dim logFile As String = Path.Combine(bin, "DefaultInstanceService.log")
         File.Delete(logFile)
         Dim start As New ProcessStartInfo("mono-service", String.Format("--no-daemon -l:{0} -d:{1} -m:EvtaRioServerTest EvtaRioServerWS.exe", Path.Combine(calendars, "lock"), bin))
