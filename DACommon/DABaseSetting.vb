@@ -50,7 +50,7 @@ Public NotInheritable Class DABaseSetting
         Dim cachedIndex As Integer = -1
 
         If useCache Then
-            cachedIndex = cachedReg.BinarySearch(valueName)
+            cachedIndex = cachedReg.BinarySearch(keyName & "\" & valueName)
         End If
 
         Dim value As Object
@@ -77,7 +77,7 @@ Public NotInheritable Class DABaseSetting
 
 
         If useCache AndAlso cachedIndex < 0 Then
-            cachedReg.Add(New MapItem(Of String, Object)(valueName, value))
+            cachedReg.Add(New MapItem(Of String, Object)(keyName & "\" & valueName, value))
             cachedReg.Sort()
         End If
 
@@ -96,10 +96,10 @@ Public NotInheritable Class DABaseSetting
     Public Shared Sub SetValue(ByVal keyName As String, ByVal valueName As String, ByVal value As Object, _
                                ByVal valueKind As RegistryValueKind, Optional ByVal useEncryption As Boolean = False)
         If useCache Then
-            Dim cachedIndex As Integer = cachedReg.BinarySearch(valueName)
+            Dim cachedIndex As Integer = cachedReg.BinarySearch(keyName & "\" & valueName)
 
             If cachedIndex < 0 Then
-                cachedReg.Add(New MapItem(Of String, Object)(valueName, value))
+                cachedReg.Add(New MapItem(Of String, Object)(keyName & "\" & valueName, value))
                 cachedReg.Sort()
             Else
                 cachedReg(cachedIndex).Value = value
