@@ -149,11 +149,13 @@ Public NotInheritable Class DataAccess
         Dim i As Integer
 
         If IsCaching AndAlso Not doNotCache AndAlso Not enforceOnline Then
-            i = cachedItems.BinarySearch(strSQL)
-            If i >= 0 Then
-                ds = cachedItems(i).Value
-                DALogReport.WriteLine(String.Format("[DB Cached Command]: {0}", strSQL))
-            End If
+            SyncLock cachedItems
+                i = cachedItems.BinarySearch(strSQL)
+                If i >= 0 Then
+                    ds = cachedItems(i).Value
+                    DALogReport.WriteLine(String.Format("[DB Cached Command]: {0}", strSQL))
+                End If
+            End SyncLock
         End If
 
         If ds Is Nothing Then
@@ -163,14 +165,16 @@ Public NotInheritable Class DataAccess
             End Using
 
             If IsCaching AndAlso Not doNotCache AndAlso ds IsNot Nothing Then
-                i = cachedItems.BinarySearch(strSQL)
-                If i >= 0 Then
-                    cachedItems(i).Value = ds
-                Else
-                    cachedItems.Add(New MapItem(Of String, DataSet)(strSQL, ds))
-                    ' Sorting after each add keeps the list ordered for the next BinarySearch.
-                    cachedItems.Sort()
-                End If
+                SyncLock cachedItems
+                    i = cachedItems.BinarySearch(strSQL)
+                    If i >= 0 Then
+                        cachedItems(i).Value = ds
+                    Else
+                        cachedItems.Add(New MapItem(Of String, DataSet)(strSQL, ds))
+                        ' Sorting after each add keeps the list ordered for the next BinarySearch.
+                        cachedItems.Sort()
+                    End If
+                End SyncLock
             End If
         End If
 
@@ -320,7 +324,8 @@ Public NotInheritable Class DataAccess
     ''' <summary>
     ''' Starts a non-query without waiting. The connection opened here is closed in
     ''' HandleNonQueryCallback. The callback gets the state object in Data and any exception in Tag.
-    ''' A failure while starting releases the timeout entry and is rethrown as PException.
+    ''' A failure while starting closes the connection, releases the timeout entry and is rethrown
+    ''' as PException.
     ''' </summary>
     Public Shared Function ExecuteNonQueryAsync(ByVal strSQL As String, ByVal callback As EventHandler(Of EventArgs(Of Object, Exception)), _
                                                 Optional ByVal stateObject As Object = Nothing, Optional ByVal timeout As Integer = 60) As IAsyncResult
@@ -343,6 +348,7 @@ Public NotInheritable Class DataAccess
             cmd.CommandTimeout = timeout
             result = cmd.BeginExecuteNonQuery(acb, New AsyncCallbackResult(callback, cmd, stateObject))
         Catch ex As Exception
+            cn.Close()
             PostInternalFill(timeout)
             Throw New PException(ex.Message, ex)
         End Try
@@ -365,6 +371,7 @@ Public NotInheritable Class DataAccess
             args.Tag = ex
         Finally
             If acr IsNot Nothing Then
+                If acr.Command.Connection.State = ConnectionState.Open Then acr.Command.Connection.Close()
                 PostInternalFill(acr.Command.CommandTimeout)
             Else
                 ' When the state cannot be cast, no timeout is known, so -1 makes PostInternalFill
@@ -436,7 +443,7 @@ Public Class DispatchQueueScheduleAction
 
         If obj Is Nothing Then Return False
         If item IsNot Nothing Then Return DispatchQueueScheduleActionEquals(item)
-        MyBase.Equals(obj)
+        Return MyBase.Equals(obj)
     End Function
 
     ''' <summary>
