@@ -48,11 +48,9 @@ Public Class SQLScheduleAction
         End Get
         Set(ByVal value As String)
             _Command = value
-            ' The match on "DeleteLog" is case-sensitive and only ever sets the flag. Assigning a
-            ' command without that text leaves an earlier True in place.
-            If Not String.IsNullOrEmpty(value) Then
-                If value.Contains("DeleteLog") Then isDeleteLog = True
-            End If
+            ' The match on "DeleteLog" is case-sensitive. Assigning a command without that text
+            ' clears the flag.
+            isDeleteLog = Not String.IsNullOrEmpty(value) AndAlso value.Contains("DeleteLog")
         End Set
     End Property
 #End Region
@@ -109,7 +107,7 @@ Public Class SQLScheduleAction
 
         If obj Is Nothing Then Return False
         If item IsNot Nothing Then Return SQLScheduleActionEquals(item)
-        MyBase.Equals(obj)
+        Return MyBase.Equals(obj)
     End Function
 
     ''' <summary>
