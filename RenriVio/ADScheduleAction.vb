@@ -107,7 +107,7 @@ Public Class ADScheduleAction
         If iatsa IsNot Nothing Then
             Return ADScheduleActionEquals(iatsa)
         Else
-            MyBase.Equals(obj)
+            Return MyBase.Equals(obj)
         End If
 
     End Function
