@@ -11,8 +11,8 @@ Public Class TemplateHeader
 
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        ' DirectCast throws if obj is some other type; Nothing passes through and gives False.
-        Return FilterTemplateEquals(Me, DirectCast(obj, TemplateHeader))
+        ' TryCast turns any other type into Nothing, which gives False, as Nothing does.
+        Return FilterTemplateEquals(Me, TryCast(obj, TemplateHeader))
     End Function
 
 
