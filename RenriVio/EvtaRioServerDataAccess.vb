@@ -21,7 +21,7 @@ Public Class EvtaRioServerDataAccess : Inherits CommonDataAccess
     ''' </summary>
     Public Sub ValidateOrganizationsChatServerAndPortNumber()
         Dim chatServer As String
-        Dim chatServerPort As Integer
+        Dim chatServerPort As Integer?
 
         Dim ChatServerPortNumberTable As DataSet
         ChatServerPortNumberTable = GetOrganizationsChatServerAndPortNumber()
@@ -30,15 +30,14 @@ Public Class EvtaRioServerDataAccess : Inherits CommonDataAccess
             If ChatServerPortNumberTable.Tables.Count > 0 Then
                 If ChatServerPortNumberTable.Tables(0).Rows.Count <> 0 Then
                     chatServer = ChatServerPortNumberTable.Tables(0).Rows(0).Field(Of String)("ChatServer")
-                    ' Field(Of Integer) cannot yield a null value, so a stored null port throws
-                    ' here rather than being treated as different.
-                    chatServerPort = ChatServerPortNumberTable.Tables(0).Rows(0).Field(Of Integer)("ChatServerPort")
+                    ' A stored null port is read as an empty value and treated as different.
+                    chatServerPort = ChatServerPortNumberTable.Tables(0).Rows(0).Field(Of Integer?)("ChatServerPort")
 
                     ' One mismatch is enough to write both values. For example, stored
                     ' "chathost"/5222 against settings "chathost"/5223 sends both fields. A
                     ' Nothing address compares equal to an empty string under VB string
                     ' comparison.
-                    If (chatServer <> EvtaRioSettings.ChatServerAddress OrElse chatServerPort <> EvtaRioSettings.ChatTCPPort) Then
+                    If (chatServer <> EvtaRioSettings.ChatServerAddress OrElse Not chatServerPort.HasValue OrElse chatServerPort.Value <> EvtaRioSettings.ChatTCPPort) Then
 
                         Dim parameters As New ArrayList(Of Item)()
 
