@@ -59,9 +59,9 @@ Public Class JalvoBexSettings
     End Property
 
     ''' <summary>
-    ''' If any step throws, the exception is swallowed and the remaining steps are skipped, so the
-    ''' registry can hold the new values while the organisation records and listeners do not. The
-    ''' caller gets no sign of failure. tapChangeUserStatusByServer is only sent to the database and
+    ''' If any step throws, the remaining steps are skipped and the exception is passed on to the
+    ''' caller, so the registry can hold the new values while the organisation records and listeners
+    ''' do not. tapChangeUserStatusByServer is only sent to the database and
     ''' never stored in the registry.
     ''' </summary>
     Public Sub SetTAPISettings(ByVal enableTAPI As Boolean, ByVal providerName As String, ByVal tapChangeUserStatusByServer As Boolean)
@@ -79,6 +79,7 @@ Public Class JalvoBexSettings
             ' compared with the stored ones.
             RaiseEvent TAPISettingsChanged(Me, EventArgs.Empty)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -165,7 +166,7 @@ Public Class JalvoBexSettings
     End Property
 
     ''' <summary>
-    ''' Failures are swallowed here as in SetTAPISettings. A failed database update leaves the new
+    ''' Failures are passed on to the caller here as in SetTAPISettings. A failed database update leaves the new
     ''' port and address in the registry, and ChatSettingsChanged is not raised.
     ''' </summary>
     Public Sub SetChatSettings(ByVal serverAddress As String, ByVal tcpPort As Integer)
@@ -183,6 +184,7 @@ Public Class JalvoBexSettings
             RaiseEvent ChatSettingsChanged(Me, EventArgs.Empty)
 
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
