@@ -359,7 +359,7 @@ Public Class SyncUserCollection
 
                 If item.Action = DACommon.LogLineType.NotProcessed Then
                     If item.Enabled Then
-                        item.Action = DACommon.LogLineType.Disabled
+                        item.Action = DACommon.LogLineType.Modified
                     ElseIf item.IsAddedByAD = 1 Then
                         item.Action = DACommon.LogLineType.AddedByAD
                     Else
@@ -473,20 +473,21 @@ Public Class SyncUserCollection
             DACommon.DALogReport.WriteLine("[Unhandled Exception]: " & HelperLibrary.AdvMessageBox.PrintExceptionRec(excp), False)
         End Try
 
-        ' If a SynchronizationCompleted handler throws, the reset of InternalOnProgress below
-        ' is skipped. Manual runs rethrow to the caller; other run types only write to the
+        ' If a SynchronizationCompleted handler throws, InternalOnProgress is still reset
+        ' below. Manual runs rethrow to the caller; other run types only write to the
         ' log.
         Try
             RaiseEvent SynchronizationCompleted(Me, EventArgs.Empty)
 
             RaiseEvent StatusInfoChanged(Me, New EventArgs(Of String)("Completed."))
-            InternalOnProgress = False
         Catch excp As Exception
             If type_Renamed = SyncType.Manual Then
                 Throw excp
             Else
                 DACommon.DALogReport.WriteLine("[Unhandled Exception]: " & HelperLibrary.AdvMessageBox.PrintExceptionRec(excp), False)
             End If
+        Finally
+            InternalOnProgress = False
         End Try
     End Sub
 
@@ -555,36 +556,37 @@ Public Class SyncUserCollection
         ' Captured before the creation-date search and stored as the new TemplateDate, so the
         ' next run looks from this point on.
         yesterdayDate = DateTime.Now
-        ' TemplateDate is converted to UTC and written as two-digit-year digits with a literal
-        ' Z. It is joined to the template filter by an LDAP AND.
-        Dim ADUsersFound As SearchResultCollection = aDirectory_Renamed.Search(String.Format("(&(whenCreated>={0}){1})", TemplateHeader.TemplateDate.ToUniversalTime.ToString("yyMMddHHmmssZ"), TemplateHeader.Filter))
+        ' TemplateDate is converted to UTC and written as four-digit-year digits with a literal
+        ' .0Z. It is joined to the template filter by an LDAP AND.
+        Using ADUsersFound As SearchResultCollection = aDirectory_Renamed.Search(String.Format("(&(whenCreated>={0}){1})", TemplateHeader.TemplateDate.ToUniversalTime.ToString("yyyyMMddHHmmss'.0Z'"), TemplateHeader.Filter))
 
-        For Each userFound As SearchResult In ADUsersFound
-            If cancel_Renamed Then
-                Return
-            End If
-
-            newUser = New SyncUser
-            newUser.SetValues(userFound)
-            adItems_Renamed.Add(newUser)
-
-            ' Each newly created user not yet in the template is stored as a User line, so
-            ' later runs bind it directly by path.
-            If TemplateHeader.OrganizationSys > 0 Then
-                'Check if new users are added to the templateLine
-                Dim templateLineLinkParams As ArrayList(Of Item)
-                templateLineLinkParams = New ArrayList(Of Item)
-                templateLineLinkParams.Add(New Item("OrganizationSys", TemplateHeader.OrganizationSys))
-                templateLineLinkParams.Add(New Item("ADItemTypeSys", CInt(GlobalLibrary.Global.ADItemType.User)))
-                templateLineLinkParams.Add(New Item("ADItemPath", userFound.Path))
-                duplicationDtSet = DataAcess.GetADTemplateLine(templateLineLinkParams, True)
-
-                If duplicationDtSet Is Nothing Then
-                    DataAcess.InsertUpdateADTemplateLine(templateLineLinkParams)
-                    isAdded = True
+            For Each userFound As SearchResult In ADUsersFound
+                If cancel_Renamed Then
+                    Return
                 End If
-            End If
-        Next
+
+                newUser = New SyncUser
+                newUser.SetValues(userFound)
+                adItems_Renamed.Add(newUser)
+
+                ' Each newly created user not yet in the template is stored as a User line, so
+                ' later runs bind it directly by path.
+                If TemplateHeader.OrganizationSys > 0 Then
+                    'Check if new users are added to the templateLine
+                    Dim templateLineLinkParams As ArrayList(Of Item)
+                    templateLineLinkParams = New ArrayList(Of Item)
+                    templateLineLinkParams.Add(New Item("OrganizationSys", TemplateHeader.OrganizationSys))
+                    templateLineLinkParams.Add(New Item("ADItemTypeSys", CInt(GlobalLibrary.Global.ADItemType.User)))
+                    templateLineLinkParams.Add(New Item("ADItemPath", userFound.Path))
+                    duplicationDtSet = DataAcess.GetADTemplateLine(templateLineLinkParams, True)
+
+                    If duplicationDtSet Is Nothing Then
+                        DataAcess.InsertUpdateADTemplateLine(templateLineLinkParams)
+                        isAdded = True
+                    End If
+                End If
+            Next
+        End Using
 
         ' The header is rewritten only when at least one line was added this run.
         If isAdded AndAlso TemplateHeader.OrganizationSys > 0 Then
@@ -649,8 +651,8 @@ Public Class SyncUserCollection
         If cancel_Renamed Then
             Return
         End If
-        processedUsersCount = processedUsersCount + 1
-        RaiseEvent ProgressChanged(Me, EventArgs(Of Integer, Integer).Create(processedUsersCount, mergedItems_Renamed.Count))
+        Dim newCount As Integer = Threading.Interlocked.Increment(processedUsersCount)
+        RaiseEvent ProgressChanged(Me, EventArgs(Of Integer, Integer).Create(newCount, mergedItems_Renamed.Count))
 
         'Notify subscribers
         RaiseEvent UserSynchronized(Me, e)
