@@ -15,6 +15,11 @@ Partial Public Class ActiveDirectorySync
     ''' </summary>
     Private Callback As IActiveDirecotrySyncCallback
 
+    ''' <summary>
+    ''' The incoming channel of the client held in Callback.
+    ''' </summary>
+    Private CallbackChannel As Object
+
     Private _ServiceData As EvtaRioServerService
 
     Public Event Refreshed As EventHandler
@@ -216,7 +221,10 @@ Partial Public Class ActiveDirectorySync
 
     Public Sub ChannelClosed(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Callback = Nothing
+            If sender Is CallbackChannel Then
+                Callback = Nothing
+                CallbackChannel = Nothing
+            End If
         Catch ex As Exception
             DALogReport.WriteLine(ex)
             ServiceData.DataAccess.ReportAnomaly(ex)
@@ -229,6 +237,7 @@ Partial Public Class ActiveDirectorySync
             ' Must be called inside a client operation so that OperationContext.Current
             ' exists. A new registration replaces any earlier client.
             Callback = OperationContext.Current.GetCallbackChannel(Of IActiveDirecotrySyncCallback)()
+            CallbackChannel = OperationContext.Current.Channel
             ' When the channel closes, the callback is dropped so that later events are not
             ' sent to a dead channel.
             AddHandler OperationContext.Current.Channel.Closed, AddressOf ChannelClosed
