@@ -683,7 +683,8 @@ Public Class ChatMessage
     End Function
 
     Protected Shared Sub ExtractV1(ByVal msg As String, ByRef chatMessage As ChatMessage)
-        Dim values() As String = msg.Split(New String() {MessageSeparator, MessageDataSeparator}, StringSplitOptions.None)
+        Dim dataIndex As Integer = msg.IndexOf(MessageDataSeparator)
+        Dim values() As String = If(dataIndex >= 0, msg.Substring(0, dataIndex) & MessageSeparator, msg).Split(New String() {MessageSeparator, MessageDataSeparator}, StringSplitOptions.None)
         If values.Length > 0 Then
             Dim strType As String = values(0).ToUpper
             If strType = EvtaRioServerWS.ChatMessageType.ConnectionRequest.ToString.ToUpper Then
@@ -701,8 +702,8 @@ Public Class ChatMessage
             End If
         End If
         If values.Length > 1 Then
-            'Real message is in the last array element.
-            chatMessage.Message = values(values.Length - 1)
+            'Real message follows the data separator, or is in the last array element.
+            chatMessage.Message = If(dataIndex >= 0, msg.Substring(dataIndex + MessageDataSeparator.Length), values(values.Length - 1))
         End If
         If values.Length > 3 Then
             Try
@@ -875,7 +876,7 @@ Public Class ChatMessage
                 End If
                 result = String.Format("{1}{0}{2}{0}{3}{0}{4}{0}{5}{0}{6}{0}{7}{0}{8}{0}{9}{0}{10}{0}{11}{0}{12}{0}{13}{0}{14}{0}{15}{0}{16}{17}", MessageSeparator, chatMessageType_Renamed.ToString.ToUpper, Date.Now.ToString, CommonDataAccess.ClientTimeZoneOffsetShared.TotalMinutes.ToString, fromUserName_Renamed, fromFullName_Renamed, contactSys, ToUserNameStr, orgSys, organizationName_Renamed, String.Empty, String.Empty, String.Empty, onlineOfflineInfo, Ext, ChatVersionString, MessageDataSeparator, message_Renamed)
             Case EvtaRioServerWS.ChatMessageType.ConnectionRequest
-                result = String.Format("{0}{1}{2}{1}{3}{1}{4}{1}{5}{1}{6}{1}{1}{7}{1}{8}{1}{9}{1}{10}{1}{11}{12}", EvtaRioServerWS.ChatMessageType.ConnectionRequest.ToString.ToUpper, MessageSeparator, Date.Now.ToString, CommonDataAccess.ClientTimeZoneOffsetShared.TotalMinutes.ToString, fromUserName_Renamed, fromFullName_Renamed, contactSys, orgSys, organizationName_Renamed, Ext, ChatVersionString, MessageDataSeparator, message_Renamed)
+                result = String.Format("{0}{1}{2}{1}{3}{1}{4}{1}{5}{1}{6}{1}{1}{7}{1}{8}{1}{1}{1}{1}{9}{1}{10}{1}{11}{12}", EvtaRioServerWS.ChatMessageType.ConnectionRequest.ToString.ToUpper, MessageSeparator, Date.Now.ToString, CommonDataAccess.ClientTimeZoneOffsetShared.TotalMinutes.ToString, fromUserName_Renamed, fromFullName_Renamed, contactSys, orgSys, organizationName_Renamed, Ext, ChatVersionString, MessageDataSeparator, message_Renamed)
             Case EvtaRioServerWS.ChatMessageType.Ping, EvtaRioServerWS.ChatMessageType.Pong
                 result = String.Format("{0}{1}", chatMessageType_Renamed.ToString.ToUpper, MessageSeparator)
             Case Else
@@ -957,7 +958,7 @@ Public Class ChatMessage
     Public Function Clone() As Object Implements ICloneable.Clone
         Dim instance As New ChatMessage()
         instance.ApplicationName = If(Me.ApplicationName Is Nothing, Nothing, Me.ApplicationName.Substring(0))
-        instance.ApplicationVersion = New Version(Me.ApplicationVersion.ToString())
+        instance.ApplicationVersion = If(Me.ApplicationVersion Is Nothing, Nothing, New Version(Me.ApplicationVersion.ToString()))
         instance.ChatFontColor = Color.FromArgb(Me.ChatFontColor.ToArgb())
         instance.ChatFontName = If(Me.ChatFontName Is Nothing, Nothing, Me.ChatFontName.Substring(0))
         instance.ChatFontSize = Me.ChatFontSize
