@@ -12,6 +12,7 @@ Imports System.Reflection
 Public Class ChatService
     Implements IChatService
     Private Callback As IChatServiceCallback
+    Private CallbackChannel As Object
 #Region "Fields"
     Private _ServiceData As EvtaRioServerService
     Private WithEvents serverListener As Winsock
@@ -183,9 +184,9 @@ Public Class ChatService
                     value.Key.ReceivedPongDate = DateTime.Now
                     If ServiceData.EBDataAccess.EvtaRioSettings.ChatEnabled Then
                         msgCallback.Add(msg)
-                        If value.Key.ContactSys > 0 OrElse socket.State = WinsockStates.Closed OrElse socket.State = WinsockStates.Closing Then
+                        If value.Key.ContactSys > 0 Then
                             SendMessage(msg)
-                        Else
+                        ElseIf socket.State <> WinsockStates.Closed AndAlso socket.State <> WinsockStates.Closing Then
                             socket.Close()
                         End If
                         userCallback.Add(New Item(Of Boolean, UserChatSession)(True, value.Key))
@@ -198,7 +199,7 @@ Public Class ChatService
                     value.Key.ReceivedPongDate = DateTime.Now
                     If ServiceData.EBDataAccess.EvtaRioSettings.ChatEnabled Then
                         msgCallback.Add(msg)
-                        If value.Key.ContactSys > 0 OrElse socket.State = WinsockStates.Closed OrElse socket.State = WinsockStates.Closing Then
+                        If value.Key.ContactSys > 0 Then
                             If msg.ChatMessageAction = ChatMessageAction.NotWriting _
                             OrElse msg.ChatMessageAction = ChatMessageAction.Writing _
                             OrElse msg.ChatMessageAction = ChatMessageAction.Delivered Then
@@ -342,7 +343,7 @@ Public Class ChatService
             If socket.State = WinsockStates.Connected AndAlso e.ErrorCode = Net.Sockets.SocketError.Success Then Exit Sub
             value = clients.Item(socket)
             If value Is Nothing Then Exit Sub
-            If value.Value.State <> WinsockStates.Closed OrElse value.Value.State <> WinsockStates.Closing Then
+            If value.Value.State <> WinsockStates.Closed AndAlso value.Value.State <> WinsockStates.Closing Then
                 value.Value.Close()
             End If
             clients.Remove(value)
@@ -381,7 +382,7 @@ Public Class ChatService
             End If
             value = clients.Item(socket)
             If value Is Nothing Then Exit Sub
-            If value.Value.State <> WinsockStates.Closed OrElse value.Value.State <> WinsockStates.Closing Then
+            If value.Value.State <> WinsockStates.Closed AndAlso value.Value.State <> WinsockStates.Closing Then
                 value.Value.Close()
             End If
             clients.Remove(value)
@@ -884,7 +885,7 @@ Public Class ChatService
 
     Public Sub ChannelClosed(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Callback = Nothing
+            If sender Is CallbackChannel Then Callback = Nothing
         Catch ex As Exception
             ReportError(ex)
         End Try
@@ -1134,6 +1135,7 @@ Public Class ChatService
     Public Sub RegisterCallback() Implements WSCommon.IRegisterCallback.RegisterCallback
         Try
             Callback = OperationContext.Current.GetCallbackChannel(Of IChatServiceCallback)()
+            CallbackChannel = OperationContext.Current.Channel
             AddHandler OperationContext.Current.Channel.Closed, AddressOf ChannelClosed
         Catch ex As Exception
             ReportError(ex)
