@@ -102,12 +102,20 @@ Public Class EvtaRioServerService
             End If
 
             ' Chat is stopped before the hosts are queued for closing.
-            chat.Stop()
+            If chat IsNot Nothing Then
+                chat.Stop()
+            End If
 
-            activeSync.StopManualSync()
+            If activeSync IsNot Nothing Then
+                activeSync.StopManualSync()
+            End If
 
-            CloseWrapperList.Add(New CloseWrapper(AddressOf chatHost.Close))
-            CloseWrapperList.Add(New CloseWrapper(AddressOf activeDirectorySyncHost.Close))
+            If chatHost IsNot Nothing Then
+                CloseWrapperList.Add(New CloseWrapper(AddressOf chatHost.Close))
+            End If
+            If activeDirectorySyncHost IsNot Nothing Then
+                CloseWrapperList.Add(New CloseWrapper(AddressOf activeDirectorySyncHost.Close))
+            End If
 
             MyBase.OnStop()
 
