@@ -241,6 +241,7 @@ Imports HelperLibrary
                 While Not p.HasExited
                     Thread.Sleep(100)
                 End While
+                p.Dispose()
             End If
 
         Catch ex As Exception
