@@ -12,7 +12,7 @@ Imports RenriVio
 <XmlRoot(Namespace:="EBChat", IsNullable:=True, ElementName:="ChatMsg", DataType:="ChatMsg")> _
 Public Class XChatMsg
     ''' <summary>
-    ''' The parameterless constructor leaves this Nothing, and every property dereferences it, so it
+    ''' The parameterless constructor assigns a new ChatMessage, and every property dereferences it, so it
     ''' must be assigned before any property is read or set.
     ''' </summary>
     Protected msg As ChatMessage
@@ -21,6 +21,7 @@ Public Class XChatMsg
     ''' XmlSerializer needs a public parameterless constructor to create instances.
     ''' </summary>
     Public Sub New()
+        msg = New ChatMessage()
     End Sub
 
     Public Sub New(ByVal msg As ChatMessage)
