@@ -193,7 +193,7 @@ Public Class [Global]
     Public Const ErrInvalidADUser As String = "Invalid ActiveDirectory User Name and Password."
     Public Const ErrInvalidAutoLogin As String = "Invalid User Name and Password for auto login."
     Public Const ErrEmptyUser As String = "User Name and Password can not be empty."
-    Public Const ErrInvalidDate As String = "Invalid datePublic Const  End Date cannot be before Start Date."
+    Public Const ErrInvalidDate As String = "Invalid date. End Date cannot be before Start Date."
     Public Const ErrInvalidValue As String = "Invalid value."
     ''' <summary>
     ''' The 30 in this text duplicates MinRefreshInterval. If the constant changes, the message must
@@ -216,7 +216,8 @@ Public Class [Global]
     Public Const ErrServerIsNotOperational As String = "The Active Directory server connection is unavailable.  Please check your network connection and ensure you have authenticated to the domain or server as an administrator."
     Public Const ErrInvalidDBConnection As String = "Invalid Database connection, please check your settings."
     Public Const ErrUnhandledException As String = "Sorry for the inconvenience. Please contact your administrator about this problem."
-    Public Const ErrUnhandledExceptionTerminating As String = "Sorry for the inconvenience. Save your work because the application is closing.\r\nPlease contact your administrator about this problem."
+    Public Const ErrUnhandledExceptionTerminating As String = "Sorry for the inconvenience. Save your work because the application is closing." & vbCrLf & _
+                                                              "Please contact your administrator about this problem."
     Public Const ErrErrorHeader As String = "Error"
     Public Const ErrWarningHeader As String = "Warning"
     Public Const ErrInfoHeader As String = "Information"
@@ -228,7 +229,7 @@ Public Class [Global]
     Public Const MsgConnectionSucceeded As String = "Test connection succeeded."
     Public Const MsgHelpDesk As String = "You have successfully submitted a help desk request." & vbCrLf & _
                                          "We will address your concerns as quickly as possible."
-    Public Const MsgProgramInTray As String = "EvtaRio application is already runningPublic Const  please check your system tray."
+    Public Const MsgProgramInTray As String = "EvtaRio application is already running, please check your system tray."
 
     Public Const MsgUpdating As String = "Updating..."
     Public Const MsgADIsNotInit As String = "AD is not initialized."
