@@ -243,10 +243,12 @@ Public Class Service
 
         cnConnection = New SqlConnection(strConnectionString)
         cnConnection.Open()
-        daAdapter = New SqlDataAdapter(strSQL, strConnectionString)
-        daAdapter.Fill(dsReturnDataSet)
-
-        cnConnection.Close()
+        Try
+            daAdapter = New SqlDataAdapter(strSQL, cnConnection)
+            daAdapter.Fill(dsReturnDataSet)
+        Finally
+            cnConnection.Close()
+        End Try
 
         Return dsReturnDataSet
     End Function
@@ -269,20 +271,24 @@ Public Class Service
             comm.Parameters.Add(param)
         Next
 
-        daAdapter = New SqlDataAdapter(comm)
-        daAdapter.Fill(dsReturnDataSet)
-        cnConnection.Close()
+        Try
+            daAdapter = New SqlDataAdapter(comm)
+            daAdapter.Fill(dsReturnDataSet)
+        Finally
+            cnConnection.Close()
+        End Try
 
         Return dsReturnDataSet
     End Function
 
     Public Function WebServiceExecuteStoredProcedure(ByVal strSp As String, ByVal params() As SqlParameter)
+        Dim cnConnection As SqlConnection = Nothing
         Try
             Dim dsReturnDataSet As New DataSet
             Dim daAdapter As SqlDataAdapter
             Dim strConnectionString As String = ConfigurationManager.AppSettings("ConnectionString")
 
-            Dim cnConnection As New SqlConnection(strConnectionString)
+            cnConnection = New SqlConnection(strConnectionString)
             cnConnection.Open()
 
             Dim comm As SqlClient.SqlCommand = cnConnection.CreateCommand
@@ -301,6 +307,8 @@ Public Class Service
             Return dsReturnDataSet
         Catch ex As Exception
             Return Nothing
+        Finally
+            If cnConnection IsNot Nothing Then cnConnection.Close()
         End Try
     End Function
 
@@ -320,12 +328,14 @@ Public Class Service
         comm = New SqlClient.SqlCommand(strSQLCommandDecrypted, con)
 
         con.Open()
-        da = New SqlDataAdapter(strSQLCommandDecrypted, strConnectionString)
-        da.Fill(dsQueryDataSet)
+        Try
+            da = New SqlDataAdapter(strSQLCommandDecrypted, con)
+            da.Fill(dsQueryDataSet)
+        Finally
+            con.Close()
+        End Try
 
         strSQLCommand = Serialize(dsQueryDataSet)
-
-        con.Close()
 
         Dim encData As Byte() = objTripleDES.Encrypt(strSQLCommand)
         Return encData
@@ -337,11 +347,11 @@ Public Class Service
         Dim strSQLCommand As String
         Dim TripleDES As New TripleDES
         strSQLCommand = Nothing
+        Dim sqlConPer As SqlClient.SqlConnection = Nothing
 
         Try
             strSQLCommand = TripleDES.Decrypt(bytSQLString)
             Dim sqlComPer As SqlClient.SqlCommand
-            Dim sqlConPer As SqlClient.SqlConnection
             Dim strConnectionString As String = ConfigurationManager.AppSettings("ConnectionString")
             sqlConPer = New SqlClient.SqlConnection(strConnectionString)
             sqlComPer = New SqlClient.SqlCommand(strSQLCommand, sqlConPer)
@@ -352,13 +362,15 @@ Public Class Service
         Catch ex As Exception
             ErrorManager(ex.Message, strSQLCommand)
             Return False
+        Finally
+            If sqlConPer IsNot Nothing Then sqlConPer.Close()
         End Try
     End Function
 
     Public Function WebServiceSQLRunCommand(ByVal strSQL As String) As Boolean
+        Dim sqlConPer As SqlClient.SqlConnection = Nothing
         Try
             Dim sqlComPer As SqlClient.SqlCommand
-            Dim sqlConPer As SqlClient.SqlConnection
             Dim strConnectionString As String = ConfigurationManager.AppSettings("ConnectionString")
             sqlConPer = New SqlClient.SqlConnection(strConnectionString)
             sqlComPer = New SqlClient.SqlCommand(strSQL, sqlConPer)
@@ -369,6 +381,8 @@ Public Class Service
         Catch ex As Exception
             ErrorManager(ex.Message, strSQL)
             Return False
+        Finally
+            If sqlConPer IsNot Nothing Then sqlConPer.Close()
         End Try
     End Function
 
@@ -442,7 +456,7 @@ Public Class Service
                 Return False
             End If
 
-            fileWriter = New BinaryWriter(New FileStream(SourceDirectory.FullName & "\" & fileName, FileMode.Create))
+            fileWriter = New BinaryWriter(New FileStream(SourceDirectory.FullName & "\" & Path.GetFileName(fileName), FileMode.Create))
             fileWriter.Write(inputInBytes)
             fileWriter.Close()
             Return True
@@ -467,7 +481,7 @@ Public Class Service
                 Return False
             End If
 
-            binaryFile = New FileInfo(SourceDirectory.FullName & "\" & fileName)
+            binaryFile = New FileInfo(SourceDirectory.FullName & "\" & Path.GetFileName(fileName))
             If binaryFile.Exists Then
                 binaryFile.Delete()
                 Return True
@@ -485,6 +499,7 @@ Public Class Service
         Try
             Dim SourceDirectory As DirectoryInfo
             If fileName.Contains("\") Then fileName = fileName.Split("\")(fileName.Split("\").Length - 1)
+            fileName = Path.GetFileName(fileName)
             SourceDirectory = New DirectoryInfo(ConfigurationManager.AppSettings("UserPicturesPath"))
 
             If SourceDirectory.Exists = False Then
@@ -536,8 +551,10 @@ Public Class Service
             Dim DS As DataSet
             Dim strSQL = "Select UserSys,OrganizationSys, Template1, Template2, Template3 From UserFingerprints"
             DS = WebServiceSQLLoadData(strSQL)
-            _CashedTemplatesTable = New DataTable
-            If DS Is Nothing OrElse DS.Tables.Count = 0 Then Return False
+            If DS Is Nothing OrElse DS.Tables.Count = 0 Then
+                _CashedTemplatesTable = New DataTable
+                Return False
+            End If
             _CashedTemplatesTable = DS.Tables(0)
             Return True
         Catch ex As Exception
@@ -580,8 +597,9 @@ Public Class Service
             Return Nothing
         End If
 
+        Dim NativeImageBufferPtr As IntPtr = IntPtr.Zero
         Try
-            Dim NativeImageBufferPtr As IntPtr = Marshal.AllocHGlobal(imageBytes.Length)
+            NativeImageBufferPtr = Marshal.AllocHGlobal(imageBytes.Length)
             Marshal.Copy(imageBytes, 0, NativeImageBufferPtr, imageBytes.Length)
             Dim NativeRawImage As New GriauleFingerprintLibrary.DataTypes.FingerprintRawImage(NativeImageBufferPtr, w, h, resolution)
 
@@ -589,11 +607,12 @@ Public Class Service
             If Core Is Nothing Then Return Nothing
 
             Core.Extract(NativeRawImage, FingerprintTemplate)
-            Marshal.FreeHGlobal(NativeImageBufferPtr)
             Return FingerprintTemplate
 
         Catch ex As Exception
             Return Nothing
+        Finally
+            If NativeImageBufferPtr <> IntPtr.Zero Then Marshal.FreeHGlobal(NativeImageBufferPtr)
         End Try
 
     End Function
