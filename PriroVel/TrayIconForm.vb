@@ -448,8 +448,8 @@ Public Class TrayIconForm
 
                 Dim app As New Process()
                 app.StartInfo = info
-                Me.cachedProcess.BinaryAdd(New MapItem(Of String, Process)(cachedProcessKey, app))
                 app.Start()
+                Me.cachedProcess.BinaryAdd(New MapItem(Of String, Process)(cachedProcessKey, app))
             Else
                 ' An empty title means there is no window to find yet, so nothing is restored.
                 If Not String.IsNullOrEmpty(Me.cachedProcess(foundAt).Value.MainWindowTitle) Then
@@ -690,14 +690,15 @@ Public Class TrayIconForm
     ''' </summary>
     Private Sub ContextMenuStripNotificationArea_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ContextMenuStripNotificationArea.Opening
         Try
-            Dim localServiceController As New ServiceController()
+            Using localServiceController As New ServiceController()
 
-            For Each menuitem As ToolStripMenuItem In ToolStripMenuItemSelectServiceTray.DropDownItems
-                localServiceController.DisplayName = menuitem.Tag.ToString()
-                localServiceController.Refresh()
+                For Each menuitem As ToolStripMenuItem In ToolStripMenuItemSelectServiceTray.DropDownItems
+                    localServiceController.DisplayName = menuitem.Tag.ToString()
+                    localServiceController.Refresh()
 
-                menuitem.Text = localServiceController.DisplayName & "(" & localServiceController.Status.ToString() & ")"
-            Next
+                    menuitem.Text = localServiceController.DisplayName & "(" & localServiceController.Status.ToString() & ")"
+                Next
+            End Using
 
         Catch ex As Exception
             DALogReport.WriteLine(ex)
