@@ -41,6 +41,9 @@ Public Module CommonData
             End If
 
             If ServiceInfoField Is Nothing OrElse ServiceInfoField.State = CommunicationState.Faulted OrElse ServiceInfoField.State = CommunicationState.Closed OrElse ServiceInfoField.State = CommunicationState.Closing OrElse Not Equals(ServiceInfoField.Endpoint.ListenUri.AbsoluteUri, BaseUri.AbsoluteUri & "/ServiceInfo") Then
+                If ServiceInfoField IsNot Nothing Then
+                    ServiceInfoField.Abort()
+                End If
                 ServiceInfoField = New ServiceInfoService.ServiceInfoClient("DefaultEndPoint", BaseUri.AbsoluteUri & "/ServiceInfo")
             End If
 
