@@ -170,6 +170,7 @@ Public Class DefineScheduleForm
                 frequencyUC.weeklyOccuranceUC.blnChanged = False
                 frequencyUC.monthlyOccuranceUC.blnChanged = False
                 durationUC.blnChanged = False
+                oneTimeOccuranceUC.blnChanged = False
                 DialogResult = DialogResult.OK
 
                 'refresh service
@@ -377,7 +378,8 @@ Public Class DefineScheduleForm
             AndAlso Me.frequencyUC.weeklyOccuranceUC.blnChanged = False _
             AndAlso Me.frequencyUC.monthlyOccuranceUC.blnChanged = False _
             AndAlso Me.durationUC.blnChanged = False _
-            AndAlso Me.dailyFrequencyUC.blnChanged = False Then
+            AndAlso Me.dailyFrequencyUC.blnChanged = False _
+            AndAlso Me.oneTimeOccuranceUC.blnChanged = False Then
         Else
             bCheck = True
         End If
@@ -419,11 +421,12 @@ Public Class DefineScheduleForm
             ' schedule.
             If scheduleSys <= 0 Then Return
 
-            Dim frmTasks As New TasksReferencingScheduleForm
+            Using frmTasks As New TasksReferencingScheduleForm
 
-            frmTasks.ScheduleSys = scheduleSys
-            frmTasks.ScheduleName = txtScheduleName.Text
-            frmTasks.ShowDialog()
+                frmTasks.ScheduleSys = scheduleSys
+                frmTasks.ScheduleName = txtScheduleName.Text
+                frmTasks.ShowDialog()
+            End Using
         Catch ex As Exception
             AdvMessageBoxExt.Show(ex)
         End Try
