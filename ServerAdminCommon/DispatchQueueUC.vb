@@ -34,6 +34,9 @@ Public Class DispatchQueueUC
             DispatchQueueField.State = ServiceModel.CommunicationState.Closed OrElse _
             DispatchQueueField.State = ServiceModel.CommunicationState.Closing OrElse _
             DispatchQueueField.Endpoint.ListenUri.AbsoluteUri <> CommonData.BaseUri.AbsoluteUri & "/DispatchQueue" Then
+                If DispatchQueueField IsNot Nothing Then
+                    DispatchQueueField.Abort()
+                End If
                 ' Callbacks from the service come back to this control through this context, on
                 ' WCF threads. That is why the callback methods marshal to the UI thread first.
                 Dim ctx As New InstanceContext(Me)
@@ -812,6 +815,11 @@ Public Class DispatchQueueUC
     End Sub
 
     Public Sub RemoveDispatchJobItem(ByVal DispatchJobObj As DispatchQueueService.DispatchJob) Implements DispatchQueueService.IDispatchJobsServiceCallback.RemoveDispatchJobItem
+        If Not Me.IsDisposed AndAlso Me.IsHandleCreated AndAlso Me.InvokeRequired Then
+            BeginInvoke(New OneParamSub(AddressOf RemoveDispatchJobItem), DispatchJobObj)
+            Exit Sub
+        End If
+
         Try
             If ListViewCurrentlyProcessJob.Items.Count <> 0 Then
                 Dim Item As ListViewItem = Me.ListViewCurrentlyProcessJob.Items(0)
