@@ -66,7 +66,7 @@ Public Class EmailSettingsUC
     Public Function ValidateControl() As Boolean Implements IValidatedUserControl.ValidateControl
         ' With email off, every other field passes unchecked.
         If Not chkEnableEmailing.Checked Then Return True
-        If tbEmail.Text.Trim.Length <> 0 AndAlso Not Regex.IsMatch(tbEmail.Text.Trim, "^([0-9a-zA-Z]([-\.\w]*[0-9a-zA-Z])*@([0-9a-zA-Z][-\w]*[0-9a-zA-Z]\.)+[a-zA-Z]{2,9})$") OrElse String.IsNullOrEmpty(txtSMTPServer.Text) OrElse (CheckBoxForceEmails.Checked AndAlso Not Regex.IsMatch(TextBoxForceEmails.Text.Trim, "^([0-9a-zA-Z]([-\.\w]*[0-9a-zA-Z])*@([0-9a-zA-Z][-\w]*[0-9a-zA-Z]\.)+[a-zA-Z]{2,9})$")) Then Return False
+        If tbEmail.Text.Trim.Length <> 0 AndAlso Not Regex.IsMatch(tbEmail.Text.Trim, "^([0-9a-zA-Z]([-\.\w]*[0-9a-zA-Z])*@([0-9a-zA-Z][-\w]*[0-9a-zA-Z]\.)+[a-zA-Z]{2,9})$") OrElse String.IsNullOrEmpty(txtSMTPServer.Text.Trim) OrElse (CheckBoxForceEmails.Checked AndAlso Not Regex.IsMatch(TextBoxForceEmails.Text.Trim, "^([0-9a-zA-Z]([-\.\w]*[0-9a-zA-Z])*@([0-9a-zA-Z][-\w]*[0-9a-zA-Z]\.)+[a-zA-Z]{2,9})$")) Then Return False
         Return True
     End Function
 
@@ -116,7 +116,7 @@ Public Class EmailSettingsUC
                 tbEmail.Focus()
             End If
             'Make sure that the Force Emails text is in valid e-mail format
-            If CheckBoxForceEmails.Checked AndAlso TextBoxForceEmails.Text.Trim.Length > 0 AndAlso Not System.Text.RegularExpressions.Regex.IsMatch(TextBoxForceEmails.Text.Trim, "^([0-9a-zA-Z]([-\.\w]*[0-9a-zA-Z])*@([0-9a-zA-Z][-\w]*[0-9a-zA-Z]\.)+[a-zA-Z]{2,9})$") Then
+            If CheckBoxForceEmails.Checked AndAlso Not System.Text.RegularExpressions.Regex.IsMatch(TextBoxForceEmails.Text.Trim, "^([0-9a-zA-Z]([-\.\w]*[0-9a-zA-Z])*@([0-9a-zA-Z][-\w]*[0-9a-zA-Z]\.)+[a-zA-Z]{2,9})$") Then
                 AdvMessageBoxExt.Show("Force Email is not in correct format.", "Error", HelperLibrary.AdvMessageBoxIcon.Error, True)
                 TextBoxForceEmails.Focus()
             End If
@@ -155,17 +155,19 @@ Public Class EmailSettingsUC
             End Try
             ' Uses the current, unsaved field values, so settings can be tested before saving.
             ' Retry count and redirection are not applied.
-            Dim mSmtpClient As New SmtpClient
-            mSmtpClient.Host = txtSMTPServer.Text
-            mSmtpClient.Credentials = New System.Net.NetworkCredential(txtUsername.Text, txtPassword.Text)
-            Dim mail As New MailMessage
-            ' The notification address is both sender and recipient. An empty one passes
-            ' validation but makes MailAddress throw, which the outer handler reports.
-            mail.From = New MailAddress(tbEmail.Text)
-            mail.To.Add(tbEmail.Text)
-            mail.Subject = CommonData.CustomActions.ApplicationName & " E-Mail Test"
-            mail.Body = "This is a test e-mail to confirm your SMTP settings and your notifications e-mail is valid"
-            mSmtpClient.Send(mail)
+            Using mSmtpClient As New SmtpClient
+                mSmtpClient.Host = txtSMTPServer.Text
+                mSmtpClient.Credentials = New System.Net.NetworkCredential(txtUsername.Text, txtPassword.Text)
+                Using mail As New MailMessage
+                    ' The notification address is both sender and recipient. An empty one passes
+                    ' validation but makes MailAddress throw, which the outer handler reports.
+                    mail.From = New MailAddress(tbEmail.Text)
+                    mail.To.Add(tbEmail.Text)
+                    mail.Subject = CommonData.CustomActions.ApplicationName & " E-Mail Test"
+                    mail.Body = "This is a test e-mail to confirm your SMTP settings and your notifications e-mail is valid"
+                    mSmtpClient.Send(mail)
+                End Using
+            End Using
             MessageBox.Show("A mail has been sent to the notification email address successfully", "Success", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
             AdvMessageBoxExt.Show(ex, "Error", HelperLibrary.AdvMessageBoxIcon.Error, True)
