@@ -103,8 +103,11 @@ Public Class FrequencyUC
     End Sub
 
    Private Sub uc_ValueChanged(sender As Object, e As System.EventArgs) Handles weeklyOccuranceUC.ValueChanged, monthlyOccuranceUC.ValueChanged, dailyOccuranceUC.ValueChanged
-      ' Forwards the child's event with the child as sender, and does not check blnLoadingData or
-      ' set blnChanged.
-      RaiseEvent ValueChanged(sender, e)
+      ' Forwards the child's event with the child as sender, only for user changes, and marks the
+      ' control changed.
+      If (Not Me.blnLoadingData) Then
+         Me.blnChanged = True
+         RaiseEvent ValueChanged(sender, e)
+      End If
    End Sub
 End Class
