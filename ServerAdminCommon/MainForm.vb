@@ -284,7 +284,8 @@ Public Class MainForm
                     If iHandleService IsNot Nothing Then
                         Try
                             iHandleService.ServiceStarted()
-                        Catch
+                        Catch ex As Exception
+                            DALogReport.WriteLine(ex)
                         End Try
                     End If
                 Next
