@@ -133,6 +133,7 @@ Public Class MonthlyOccuranceUC
 
 
     Public Sub LoadInitialValues()
+        Dim blnWasLoading As Boolean = blnLoadingData
         blnLoadingData = True
         ' Day 1 to 31 regardless of month length; repeat interval 1 to 99 months.
         numericUpDownDayOfMonth.Minimum = 1
@@ -155,7 +156,7 @@ Public Class MonthlyOccuranceUC
         cbOrder.SelectedIndex = 0
         cbWeekdays.SelectedIndex = 0
 
-        blnLoadingData = False
+        blnLoadingData = blnWasLoading
     End Sub
 
     Private Sub MonthlyOccuranceUC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
