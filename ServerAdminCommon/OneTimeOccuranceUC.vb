@@ -40,8 +40,9 @@ Public Class OneTimeOccuranceUC
         Try
             Call CommonData.SetDefaultFonts(Me)
 
-            dtpDate.Value = System.DateTime.Now   ' Default date
-            dtpTime.Value = System.DateTime.Now.AddHours(1)   ' Default time
+            Dim dtDefault = System.DateTime.Now.AddHours(1)
+            dtpDate.Value = dtDefault   ' Default date
+            dtpTime.Value = dtDefault   ' Default time
         Catch ex As Exception
             Call AdvMessageBoxExt.Show(ex)
         End Try
