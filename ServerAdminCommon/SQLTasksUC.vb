@@ -25,6 +25,9 @@ Public Class SQLTasksUC
                     ScheduleTasksField.State = CommunicationState.Closing OrElse
                     ScheduleTasksField.Endpoint.ListenUri.AbsoluteUri <> BaseUri.AbsoluteUri + "/ScheduledTasks" Then
 
+                If ScheduleTasksField IsNot Nothing Then
+                    ScheduleTasksField.Abort()
+                End If
                 ' The callback context is this control, so GetSQLScheduleActionResult and
                 ' RunScheduleActionResult are invoked on it, usually on a non-UI thread.
                 Dim instanceContext As InstanceContext = New InstanceContext(Me)
@@ -439,6 +442,8 @@ Public Class SQLTasksUC
 
             btnProcessNow.Enabled = True
             ProcessNowToolStripMenuItem.Enabled = True
+
+            If e.Error IsNot Nothing Then AdvMessageBoxExt.Show(e.Error, "Error", AdvMessageBoxIcon.Err)
         Catch ex As Exception
             AdvMessageBoxExt.Show(ex)
         End Try
