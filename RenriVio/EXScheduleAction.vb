@@ -55,7 +55,7 @@ Public Class EXScheduleAction
 		If other IsNot Nothing Then
 			Return EXScheduleActionEquals(other)
 		Else
-			MyBase.Equals(obj)
+			Return MyBase.Equals(obj)
 		End If
 	End Function
 
