@@ -35,5 +35,9 @@ Public Class SettingsTests
 
         DABaseSetting.ClearCache()
         Assert.Equal("second", DABaseSetting.GetValue(Root, "CacheProbe", "none"))
+
+        ' The same value name under another key is its own setting.
+        Registry.SetValue(Root & "-Two", "CacheProbe", "other")
+        Assert.Equal("other", DABaseSetting.GetValue(Root & "-Two", "CacheProbe", "none"))
     End Sub
 End Class

@@ -171,6 +171,8 @@ Public Class ChatServiceTests
                     Dim atBob As ChatMessage = bobClient.WaitFor(Function(m) m.Message = "hello bob")
                     bobClient.Send(Message(bob, "Bob Ng", "bob", "hi ann", 2, "ann"))
                     Dim atAnn As ChatMessage = annClient.WaitFor(Function(m) m.Message = "hi ann")
+                    bobClient.Send(Message(bob, "Bob Ng", "bob", "pick 1|2", 2, "ann"))
+                    Assert.NotNull(annClient.WaitFor(Function(m) m.Message = "pick 1|2"))
 
                     Assert.StartsWith("<MSG_STRING>" & ChatMessage.ModeXML, atBob.RawMessage)
                     Assert.StartsWith("<MSG_STRING>MESSAGE|", atAnn.RawMessage)

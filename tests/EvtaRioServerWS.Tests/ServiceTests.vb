@@ -29,6 +29,12 @@ Public Class ServiceTests
         Return CInt(Fixture.Scalar("INSERT INTO Organizations (OrganizationName, OrganizationKey) VALUES (@p0, 'key') RETURNING OrganizationSys", name))
     End Function
 
+    ''' <summary>Whether mono-service has set its SIGTERM handler, which it does once the service's OnStart has returned.</summary>
+    Private Shared Function StopsOnTerm(ByVal service As Process) As Boolean
+        Dim caught As String = File.ReadAllLines("/proc/" & service.Id & "/status").First(Function(line) line.StartsWith("SigCgt:")).Substring(7).Trim()
+        Return (Convert.ToUInt64(caught, 16) And (1UL << 14)) <> 0
+    End Function
+
     Private Shared Function Answers(ByVal port As Integer) As Boolean
         Try
             Using client As New TcpClient("127.0.0.1", port)
@@ -54,6 +60,7 @@ Public Class ServiceTests
             Assert.True(Until(Function() Answers(chatPort), 20))
             ' The AD sync endpoint of App.config is the last host that the start opens.
             Assert.True(Until(Function() Answers(8524), 20))
+            Assert.True(Until(Function() StopsOnTerm(service), 20))
         Finally
             Process.Start("kill", "-TERM " & service.Id).WaitForExit()
             Assert.True(service.WaitForExit(30000))
@@ -63,6 +70,21 @@ Public Class ServiceTests
         Dim logged As String = File.ReadAllText(logFile)
         Assert.Contains("[EvtaRio Server Service]: Started", logged)
         Assert.Contains("[EvtaRio Server Service]: Stopped", logged)
+
+        ' With the monitor's port taken, the start ends before the AD sync is made, and the service still stops.
+        Dim taken As New TcpListener(Net.IPAddress.Any, 8523)
+        taken.Start()
+        File.Delete(logFile)
+        service = Process.Start(start)
+        Try
+            Assert.True(Until(Function() StopsOnTerm(service), 60))
+            Assert.Contains("Address already in use", File.ReadAllText(logFile))
+        Finally
+            Process.Start("kill", "-TERM " & service.Id).WaitForExit()
+            Assert.True(service.WaitForExit(30000))
+            taken.Stop()
+        End Try
+        Assert.Contains("[EvtaRio Server Service]: Stopped", File.ReadAllText(logFile))
     End Sub
 
     <Fact>
