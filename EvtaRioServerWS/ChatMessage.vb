@@ -582,7 +582,7 @@ Public Class ChatMessage
         windowID_Renamed = Guid.Empty
         ext_Renamed = String.Empty
 
-        'STG-3535 Compatible: 1.0
+        'Version 1.0 by default, for compatibility
         ChatVersion = New Version(1, 0)
     End Sub
     Public Shared Function Extract(ByVal rawMessages As String) As ArrayList(Of ChatMessage)
@@ -657,7 +657,7 @@ Public Class ChatMessage
                     ExtractV1(str, msg)
                 End If
 
-                'STG-3535 Compatibility
+                'Compatibility with version 1 clients
                 If msg.ChatVersion.Major < 2 Then
                     If msg.ChatMessageType = EvtaRioServerWS.ChatMessageType.Server Then
                         If msg.Message.ToLower.Contains(ConnectionAccepted.ToLower) Then
@@ -783,7 +783,7 @@ Public Class ChatMessage
         End If
     End Sub
     ''' <summary>
-    ''' This method was first implemented in order to solve STG-4918.
+    ''' Extracts the messages from raw bytes read in the system's default encoding.
     ''' </summary>
     Public Shared Function Extract(ByVal rawMessages As Byte()) As ArrayList(Of ChatMessage)
         Dim str As String = New String(Encoding.Default.GetChars(rawMessages))
@@ -871,7 +871,7 @@ Public Class ChatMessage
         Select Case chatMessageType_Renamed
             Case EvtaRioServerWS.ChatMessageType.Message, EvtaRioServerWS.ChatMessageType.Server, EvtaRioServerWS.ChatMessageType.TAPI
                 If WindowID <> Guid.Empty Then
-                    'STG-3535 Backward compatibility
+                    'Backward compatibility with version 1 clients
                     onlineOfflineInfo = String.Format("{0}{1}{2}{3}{4}{5}", ChatSessionSeparator, windowID_Renamed.ToString, OnlineSeparator, OnlineUserToStr, OfflineSeparator, OfflineUserToStr)
                 End If
                 result = String.Format("{1}{0}{2}{0}{3}{0}{4}{0}{5}{0}{6}{0}{7}{0}{8}{0}{9}{0}{10}{0}{11}{0}{12}{0}{13}{0}{14}{0}{15}{0}{16}{17}", MessageSeparator, chatMessageType_Renamed.ToString.ToUpper, Date.Now.ToString, CommonDataAccess.ClientTimeZoneOffsetShared.TotalMinutes.ToString, fromUserName_Renamed, fromFullName_Renamed, contactSys, ToUserNameStr, orgSys, organizationName_Renamed, String.Empty, String.Empty, String.Empty, onlineOfflineInfo, Ext, ChatVersionString, MessageDataSeparator, message_Renamed)
