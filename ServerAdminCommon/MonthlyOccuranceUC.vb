@@ -59,7 +59,7 @@ Public Class MonthlyOccuranceUC
 
         If rbDay.Checked Then
             r.RecursEveryPeriod = Convert.ToInt32(numericUpDownMonthes1.Value)
-            r.Day = CInt(CStr(numericUpDownDayOfMonth.Value))
+            r.Day = Convert.ToInt32(numericUpDownDayOfMonth.Value)
             r.MonthlyFrequencyType = ScheduleMonthlyFrequencyType.Day
         Else
             r.RecursEveryPeriod = Convert.ToInt32(numericUpDownMonthes2.Value)
