@@ -47,10 +47,11 @@ Public NotInheritable Class DABaseSetting
                                     Optional ByVal useEncryption As Boolean = False) As Object
 
 
+        Dim cacheKey As String = keyName & "\" & valueName
         Dim cachedIndex As Integer = -1
 
         If useCache Then
-            cachedIndex = cachedReg.BinarySearch(keyName & "\" & valueName)
+            cachedIndex = cachedReg.BinarySearch(cacheKey)
         End If
 
         Dim value As Object
@@ -77,7 +78,7 @@ Public NotInheritable Class DABaseSetting
 
 
         If useCache AndAlso cachedIndex < 0 Then
-            cachedReg.Add(New MapItem(Of String, Object)(keyName & "\" & valueName, value))
+            cachedReg.Add(New MapItem(Of String, Object)(cacheKey, value))
             cachedReg.Sort()
         End If
 
@@ -96,10 +97,11 @@ Public NotInheritable Class DABaseSetting
     Public Shared Sub SetValue(ByVal keyName As String, ByVal valueName As String, ByVal value As Object, _
                                ByVal valueKind As RegistryValueKind, Optional ByVal useEncryption As Boolean = False)
         If useCache Then
-            Dim cachedIndex As Integer = cachedReg.BinarySearch(keyName & "\" & valueName)
+            Dim cacheKey As String = keyName & "\" & valueName
+            Dim cachedIndex As Integer = cachedReg.BinarySearch(cacheKey)
 
             If cachedIndex < 0 Then
-                cachedReg.Add(New MapItem(Of String, Object)(keyName & "\" & valueName, value))
+                cachedReg.Add(New MapItem(Of String, Object)(cacheKey, value))
                 cachedReg.Sort()
             Else
                 cachedReg(cachedIndex).Value = value
