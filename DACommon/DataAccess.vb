@@ -146,16 +146,9 @@ Public NotInheritable Class DataAccess
                  Optional ByVal enforceOnline As Boolean = True, Optional ByVal timeout As Integer = 60) As DataSet
 
         Dim ds As DataSet = Nothing
-        Dim i As Integer
 
         If IsCaching AndAlso Not doNotCache AndAlso Not enforceOnline Then
-            SyncLock cachedItems
-                i = cachedItems.BinarySearch(strSQL)
-                If i >= 0 Then
-                    ds = cachedItems(i).Value
-                    DALogReport.WriteLine(String.Format("[DB Cached Command]: {0}", strSQL))
-                End If
-            End SyncLock
+            ds = CachedResult(strSQL)
         End If
 
         If ds Is Nothing Then
@@ -165,21 +158,40 @@ Public NotInheritable Class DataAccess
             End Using
 
             If IsCaching AndAlso Not doNotCache AndAlso ds IsNot Nothing Then
-                SyncLock cachedItems
-                    i = cachedItems.BinarySearch(strSQL)
-                    If i >= 0 Then
-                        cachedItems(i).Value = ds
-                    Else
-                        cachedItems.Add(New MapItem(Of String, DataSet)(strSQL, ds))
-                        ' Sorting after each add keeps the list ordered for the next BinarySearch.
-                        cachedItems.Sort()
-                    End If
-                End SyncLock
+                CacheResult(strSQL, ds)
             End If
         End If
 
         Return ds
     End Function
+
+    ''' <summary>
+    ''' The cached result of the query, or Nothing. The cache is locked, as queries run on several
+    ''' threads at once.
+    ''' </summary>
+    Private Shared Function CachedResult(ByVal strSQL As String) As DataSet
+        SyncLock cachedItems
+            Dim i As Integer = cachedItems.BinarySearch(strSQL)
+            If i < 0 Then Return Nothing
+            DALogReport.WriteLine(String.Format("[DB Cached Command]: {0}", strSQL))
+            Return cachedItems(i).Value
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' Stores the query's result, or replaces the one stored, under the same lock.
+    ''' </summary>
+    Private Shared Sub CacheResult(ByVal strSQL As String, ByVal ds As DataSet)
+        SyncLock cachedItems
+            Dim i As Integer = cachedItems.BinarySearch(strSQL)
+            If i >= 0 Then
+                cachedItems(i).Value = ds
+            Else
+                ' BinaryAdd keeps the list ordered for the next BinarySearch.
+                cachedItems.BinaryAdd(strSQL, ds)
+            End If
+        End SyncLock
+    End Sub
 
     ''' <summary>
     ''' Raises timeout to the largest timeout of any query already running, then registers it.
@@ -287,14 +299,9 @@ Public NotInheritable Class DataAccess
                  Optional ByVal timeout As Integer = 60) As DataSet
 
         Dim ds As DataSet = Nothing
-        Dim i As Integer
 
         If IsCaching AndAlso Not doNotCache AndAlso Not enforceOnline Then
-            i = cachedItems.BinarySearch(strSQL)
-            If i >= 0 Then
-                ds = cachedItems(i).Value
-                DALogReport.WriteLine(String.Format("[DB Cached Command]: {0}", strSQL))
-            End If
+            ds = CachedResult(strSQL)
         End If
 
         If ds Is Nothing Then
@@ -309,12 +316,7 @@ Public NotInheritable Class DataAccess
             ds = InternalFill(strSQL, sqlConnectionObj, timeout)
 
             If IsCaching AndAlso Not doNotCache AndAlso ds IsNot Nothing Then
-                i = cachedItems.BinarySearch(strSQL)
-                If i >= 0 Then
-                    cachedItems(i).Value = ds
-                Else
-                    cachedItems.BinaryAdd(strSQL, ds)
-                End If
+                CacheResult(strSQL, ds)
             End If
         End If
 
