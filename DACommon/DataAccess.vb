@@ -367,7 +367,6 @@ Public NotInheritable Class DataAccess
             args.Data = acr.StateObject
             acr.Command.EndExecuteNonQuery(result)
 
-            If acr.Command.Connection.State = ConnectionState.Open Then acr.Command.Connection.Close()
             DALogReport.WriteLine(String.Format("[End DB Command]: {0}", acr.Command.CommandText))
         Catch ex As Exception
             args.Tag = ex

@@ -303,7 +303,6 @@ Public Class Service
             dsReturnDataSet = New DataSet
             daAdapter = New SqlDataAdapter(comm)
             daAdapter.Fill(dsReturnDataSet)
-            cnConnection.Close()
             Return dsReturnDataSet
         Catch ex As Exception
             Return Nothing
@@ -357,7 +356,6 @@ Public Class Service
             sqlComPer = New SqlClient.SqlCommand(strSQLCommand, sqlConPer)
             sqlConPer.Open()
             sqlComPer.ExecuteReader()
-            sqlConPer.Close()
             Return True
         Catch ex As Exception
             ErrorManager(ex.Message, strSQLCommand)
@@ -376,7 +374,6 @@ Public Class Service
             sqlComPer = New SqlClient.SqlCommand(strSQL, sqlConPer)
             sqlConPer.Open()
             sqlComPer.ExecuteReader()
-            sqlConPer.Close()
             Return True
         Catch ex As Exception
             ErrorManager(ex.Message, strSQL)
