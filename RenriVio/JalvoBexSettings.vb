@@ -65,23 +65,18 @@ Public Class JalvoBexSettings
     ''' never stored in the registry.
     ''' </summary>
     Public Sub SetTAPISettings(ByVal enableTAPI As Boolean, ByVal providerName As String, ByVal tapChangeUserStatusByServer As Boolean)
-        Try
-            DABaseSetting.SetValue(Root, "TAPITSPProviderName", providerName, Microsoft.Win32.RegistryValueKind.String, False)
-            DABaseSetting.SetValue(Root, "TAPIEnabled", enableTAPI, Microsoft.Win32.RegistryValueKind.DWord, False)
+        DABaseSetting.SetValue(Root, "TAPITSPProviderName", providerName, Microsoft.Win32.RegistryValueKind.String, False)
+        DABaseSetting.SetValue(Root, "TAPIEnabled", enableTAPI, Microsoft.Win32.RegistryValueKind.DWord, False)
 
-            Dim items As New ArrayList(Of Item)()
-            ' The organisation records take the flags as the strings "1" and "0", not as Booleans.
-            items.Add(New Item("EnableTAPIFromServer", If(enableTAPI, "1", "0")))
-            items.Add(New Item("UpdateTAPIFromServer", If(tapChangeUserStatusByServer, "1", "0")))
-            _evtaRioServerDataAccess.UpdateOrganizationsTAPIServerSettings(items)
+        Dim items As New ArrayList(Of Item)()
+        ' The organisation records take the flags as the strings "1" and "0", not as Booleans.
+        items.Add(New Item("EnableTAPIFromServer", If(enableTAPI, "1", "0")))
+        items.Add(New Item("UpdateTAPIFromServer", If(tapChangeUserStatusByServer, "1", "0")))
+        _evtaRioServerDataAccess.UpdateOrganizationsTAPIServerSettings(items)
 
-            ' Raised on every call, even when nothing changed, because the new values are not
-            ' compared with the stored ones.
-            RaiseEvent TAPISettingsChanged(Me, EventArgs.Empty)
-        Catch ex As Exception
-            Throw
-
-        End Try
+        ' Raised on every call, even when nothing changed, because the new values are not
+        ' compared with the stored ones.
+        RaiseEvent TAPISettingsChanged(Me, EventArgs.Empty)
     End Sub
 
     Public Property DisplayChatMessages() As Boolean
@@ -170,23 +165,17 @@ Public Class JalvoBexSettings
     ''' port and address in the registry, and ChatSettingsChanged is not raised.
     ''' </summary>
     Public Sub SetChatSettings(ByVal serverAddress As String, ByVal tcpPort As Integer)
-        Try
-            DABaseSetting.SetValue(Root, "ChatTCPPort", tcpPort, Microsoft.Win32.RegistryValueKind.DWord, False)
-            DABaseSetting.SetValue(Root, "ChatServerAddress", serverAddress, Microsoft.Win32.RegistryValueKind.String, False)
+        DABaseSetting.SetValue(Root, "ChatTCPPort", tcpPort, Microsoft.Win32.RegistryValueKind.DWord, False)
+        DABaseSetting.SetValue(Root, "ChatServerAddress", serverAddress, Microsoft.Win32.RegistryValueKind.String, False)
 
-            Dim items As New ArrayList(Of Item)()
-            items.Add(New Item("ChatServer", serverAddress))
-            ' The port is stored as a DWord in the registry but is sent to the database as its
-            ' decimal text, for example 5222 becomes "5222".
-            items.Add(New Item("ChatServerPort", tcpPort.ToString()))
-            _evtaRioServerDataAccess.UpdateOrganizationsChatServerAndPortNumber(items)
+        Dim items As New ArrayList(Of Item)()
+        items.Add(New Item("ChatServer", serverAddress))
+        ' The port is stored as a DWord in the registry but is sent to the database as its
+        ' decimal text, for example 5222 becomes "5222".
+        items.Add(New Item("ChatServerPort", tcpPort.ToString()))
+        _evtaRioServerDataAccess.UpdateOrganizationsChatServerAndPortNumber(items)
 
-            RaiseEvent ChatSettingsChanged(Me, EventArgs.Empty)
-
-        Catch ex As Exception
-            Throw
-
-        End Try
+        RaiseEvent ChatSettingsChanged(Me, EventArgs.Empty)
     End Sub
 
     Public Property ChatPingPongInterval() As Integer
