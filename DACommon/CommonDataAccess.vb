@@ -1515,7 +1515,7 @@ Public Class CommonDataAccess
                     ElseIf TypeOf p.Tag Is DateTime Then
                         ' Dates are sent without milliseconds and without regard to Kind, as local
                         ' wall-clock text.
-                        tempParams &= "'" & Convert.ToDateTime(p.Tag).ToString("yyyy-MM-dd HH:mm:ss") & "'"
+                        tempParams &= "'" & Convert.ToDateTime(p.Tag).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                     ElseIf TypeOf p.Tag Is [Boolean] Then
                         If CBool(p.Tag) Then
                             tempParams &= "1"
@@ -1523,7 +1523,7 @@ Public Class CommonDataAccess
                             tempParams &= "0"
                         End If
                     ElseIf IsNumericValue(p.Tag) Then
-                        tempParams &= Convert.ToString(p.Tag)
+                        tempParams &= Convert.ToString(p.Tag, Globalization.CultureInfo.InvariantCulture)
                     Else
                         tempParams &= "'" & Convert.ToString(p.Tag).Replace("'", "''") & "'"
                     End If
@@ -1599,10 +1599,10 @@ Public Class CommonDataAccess
         End If
 
         If StartDate IsNot Nothing Then
-            Parameters.Add(New Item("StartDate", StartDate.Value.ToString("yyyy-MM-dd")))
+            Parameters.Add(New Item("StartDate", StartDate.Value.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)))
         End If
         If EndDate IsNot Nothing Then
-            Parameters.Add(New Item("EndDate", EndDate.Value.ToString("yyyy-MM-dd")))
+            Parameters.Add(New Item("EndDate", EndDate.Value.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)))
         End If
 
         Parameters.Add(New Item("ApplicationFlag", Convert.ToInt32(ApplicationFlag)))
