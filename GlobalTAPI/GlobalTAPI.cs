@@ -333,8 +333,8 @@ namespace GlobalTAPI
         /// Only the first connected or conferenced call on the address counts; the method returns
         /// as soon as it handles one. When no such call exists, an active address is marked idle.
         /// Events fire only on a real change, so repeated call-state notifications for the same
-        /// call do not repeat events. Every event is raised without a null check, so a subscriber
-        /// must be attached before any line is registered.
+        /// call do not repeat events. With no subscriber attached, a change is recorded but reported
+        /// to no one.
         /// </summary>
         void AdjustAddressStatus(JulMar.Atapi.TapiAddress tempAddress)
         {
@@ -362,7 +362,7 @@ namespace GlobalTAPI
                                 else
                                 {
                                     Addresses.AddressesStatus[tempAddress.Address].RemotePartyName = RemotePartyName;
-                                    AddressStatusChanged(this, new AddressStatusChangedEventArgs(tempAddress.Calls[i].Id,
+                                    AddressStatusChanged?.Invoke(this, new AddressStatusChangedEventArgs(tempAddress.Calls[i].Id,
                                                                                                  tempAddress.Address,
                                                                                                  AddressStatusChangeType.RemotePartyChanged,
                                                                                                  true,
@@ -376,7 +376,7 @@ namespace GlobalTAPI
                                 // A different call replaced the tracked one, so the old call is
                                 // first reported inactive with its stored details, then the new
                                 // call is reported active.
-                                AddressStatusChanged(this, new AddressStatusChangedEventArgs(Addresses.AddressesStatus[tempAddress.Address].Call.Id,
+                                AddressStatusChanged?.Invoke(this, new AddressStatusChangedEventArgs(Addresses.AddressesStatus[tempAddress.Address].Call.Id,
                                                                                              tempAddress.Address,
                                                                                              AddressStatusChangeType.StatusChanged,
                                                                                              false,
@@ -386,7 +386,7 @@ namespace GlobalTAPI
                                 Addresses.AddressesStatus[tempAddress.Address].IsCaller = IsCaller;
                                 Addresses.AddressesStatus[tempAddress.Address].RemotePartyName = RemotePartyName;
 
-                                AddressStatusChanged(this, new AddressStatusChangedEventArgs(tempAddress.Calls[i].Id,
+                                AddressStatusChanged?.Invoke(this, new AddressStatusChangedEventArgs(tempAddress.Calls[i].Id,
                                                                                                  tempAddress.Address,
                                                                                                  AddressStatusChangeType.StatusChanged,
                                                                                                  true,
@@ -401,7 +401,7 @@ namespace GlobalTAPI
                             Addresses.AddressesStatus[tempAddress.Address].Call = tempAddress.Calls[i];
                             Addresses.AddressesStatus[tempAddress.Address].IsCaller = IsCaller;
                             Addresses.AddressesStatus[tempAddress.Address].RemotePartyName = RemotePartyName;
-                            AddressStatusChanged(this, new AddressStatusChangedEventArgs(tempAddress.Calls[i].Id,
+                            AddressStatusChanged?.Invoke(this, new AddressStatusChangedEventArgs(tempAddress.Calls[i].Id,
                                                                                          tempAddress.Address,
                                                                                              AddressStatusChangeType.StatusChanged,
                                                                                              true,
@@ -418,7 +418,7 @@ namespace GlobalTAPI
                 Addresses.AddressesStatus[tempAddress.Address].IsActive = false;
                 // Uses the stored call and party because the call that ended may no longer be on
                 // the address.
-                AddressStatusChanged(this, new AddressStatusChangedEventArgs(Addresses.AddressesStatus[tempAddress.Address].Call.Id,
+                AddressStatusChanged?.Invoke(this, new AddressStatusChangedEventArgs(Addresses.AddressesStatus[tempAddress.Address].Call.Id,
                                                                              tempAddress.Address,
                                                                              AddressStatusChangeType.StatusChanged,
                                                                              false,

@@ -24,6 +24,10 @@ public class TapiTests
 
             File.AppendAllText(file, "call\t202\t7\tConnected\t5551234567\tAnn Lee\t202\t\n");
             Assert.True(SpinWait.SpinUntil(() => { lock (events) return events.Count == 1; }, TimeSpan.FromSeconds(10)));
+            // Lines are registered whole while a call is up, even with no one listening yet.
+            var unwatched = new TAPI();
+            Assert.Equal(2, unwatched.RegisterTAPI("Test TSP"));
+            unwatched.Shutdown();
             File.AppendAllText(file, "call\t202\t7\tDisconnected\t5551234567\tAnn Lee\t202\t\n");
             Assert.True(SpinWait.SpinUntil(() => { lock (events) return events.Count == 2; }, TimeSpan.FromSeconds(10)));
         }
