@@ -523,10 +523,8 @@ Public Class AD
     Public Shared Function ConvertGuidToDn(ByVal GUID As String) As String
         ' Qualifier is the Object GUID
         Dim dirObject As DirectoryEntry
-        Dim converter As New DirectoryEntry()
-        Dim path As String = converter.NativeGuid
-        dirObject = New DirectoryEntry("LDAP://{GUID=" & path & ">")
-        Return dirObject.Path.Remove(0, 7)
+        dirObject = New DirectoryEntry("LDAP://<GUID=" & GUID & ">")
+        Return dirObject.Properties("distinguishedName").Value.ToString
     End Function
 
     Public Shared Function ConvertGuidToDn(ByVal GUID As Guid) As String
