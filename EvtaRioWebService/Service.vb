@@ -522,7 +522,7 @@ Public Class Service
 #End Region
 
 #Region "Fingerprint Functions"
-    Private _Core As GriauleFingerprintLibrary.FingerprintCore
+    Private Shared _Core As GriauleFingerprintLibrary.FingerprintCore
 
     Public ReadOnly Property Core() As GriauleFingerprintLibrary.FingerprintCore
         Get
@@ -562,12 +562,13 @@ Public Class Service
     Private Function GetFingerPrintCore() As Boolean
         Try
             If _Core Is Nothing Then
-                _Core = New GriauleFingerprintLibrary.FingerprintCore()
+                Dim newCore As New GriauleFingerprintLibrary.FingerprintCore()
                 Try
-                    _Core.Initialize()
+                    newCore.Initialize()
                 Catch ex As Exception
                     Return False
                 End Try
+                _Core = newCore
             End If
             Return True
 
